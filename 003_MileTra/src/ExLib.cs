@@ -6,6 +6,7 @@ using Seldavik.Api.Common.Entities.Problems;
 using Seldavik.Api.Common.Entities.Signals;
 using Seldavik.Api.Common.Entities.Channels;
 using Seldavik.Api.Common.Entities.Connectors;
+using Seldavik.Api.Common.Entities.Filters;
 using Seldavik.Api.Common.Entities.Values;
 using Seldavik.Api.Common.Messaging;
 using Seldavik.Api.Mgc;
@@ -22,6 +23,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Diagnostics;
+using System.Globalization;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Threading;
@@ -561,6 +563,197 @@ namespace MileTra
             ErrorInfo = "";
             if (problems.Count != 0)
                 ErrorInfo = problems[0].Message;
+        }
+
+        /// <summary>
+        /// Filter names as IxviZo reads them; SetChanFilterType's codes are their indexes.
+        /// </summary>
+        private static readonly Type[] FilterTypes = { typeof(NoFilter), typeof(BesselFilter), typeof(ButterworthFilter), typeof(ButterworthFirFilter), typeof(LinearPhaseFilter) };
+        private static readonly string[] FilterNames = { "NoFilter", "Bessel", "Butterworth", "ButterworthFir", "LinearPhase" };
+
+        /// <summary>
+        /// One row per connector, and one empty row after them. Rows: 0 channel name, 1 unit ("-1":
+        /// no channel), 2 channel class, 3 filter class, 4 filter frequency, 5 connector JSON,
+        /// 6 connector index, 7 unit. CAN rows: 3 connector index, 4 connector JSON, then per
+        /// channel k from column 5+4k: name, index k, unit, channel JSON, ended by an empty cell.
+        /// </summary>
+        public void GetConnectors(int DeviceNo, out string[,] Connectors, out int NrOfConnectors, out double[] Rates, out int NrOfRates)
+        {
+            if (intDebug > 0)
+                Trace.WriteLine(string.Format("API: GetConnectors: {0}", DeviceNo));
+
+            var settings = new JsonSerializerSettings()
+            {
+                TypeNameHandling = TypeNameHandling.Objects,
+                ContractResolver = new AttributeContractResolver<IgnoreInTmsAttribute>()
+            };
+            settings.Converters.Add(new StringEnumConverter());
+
+            List<Connector> connectors = Devices[DeviceNo].Connectors;
+            NrOfConnectors = connectors.Count;
+            int columns = 8;
+            foreach (Connector connector in connectors)
+                columns = Math.Max(columns, 5 + 4 * (connector.Channels.Count + 1));
+            Connectors = new string[NrOfConnectors + 1, columns];
+
+            for (int i = 0; i < NrOfConnectors; i++)
+            {
+                Connector connector = connectors[i];
+                if (connector.Channels.Count == 0)
+                {
+                    Connectors[i, 0] = connector.Name;
+                    Connectors[i, 1] = "-1";
+                    continue;
+                }
+                Channel channel = connector.Channels[0];
+                Connectors[i, 0] = channel.Name;
+                Connectors[i, 2] = channel.GetType().Name;
+                if (channel is CanInChannel)
+                {
+                    Connectors[i, 3] = i.ToString();
+                    Connectors[i, 4] = JsonConvert.SerializeObject(connector, settings);
+                    for (int k = 0; k < connector.Channels.Count; k++)
+                    {
+                        Connectors[i, 5 + 4 * k] = connector.Channels[k].Name;
+                        Connectors[i, 6 + 4 * k] = k.ToString();
+                        Connectors[i, 7 + 4 * k] = connector.Channels[k].Signals[0].Unit ?? "";
+                        Connectors[i, 8 + 4 * k] = JsonConvert.SerializeObject(connector.Channels[k], settings);
+                    }
+                }
+                else
+                {
+                    Filter filter = channel.Signals[0].Filter;
+                    Connectors[i, 1] = UnitOf(channel);
+                    Connectors[i, 3] = filter != null ? filter.GetType().FullName : "";
+                    Connectors[i, 4] = filter != null ? ((double)filter.CutOffFrequency).ToString(CultureInfo.InvariantCulture) : "";
+                    Connectors[i, 5] = JsonConvert.SerializeObject(connector, settings);
+                    Connectors[i, 6] = i.ToString();
+                    Connectors[i, 7] = Connectors[i, 1];
+                }
+            }
+
+            Rates = Devices[DeviceNo].GetSupportedSampleRates(null, false).Select(r => (double)r).ToArray();
+            NrOfRates = Rates.Length;
+        }
+
+        private static string UnitOf(Channel channel)
+        {
+            var sensor = (channel as AnalogInChannel)?.Sensor;
+            return (sensor != null ? sensor.Unit : channel.Signals[0].Unit) ?? "";
+        }
+
+        public void ReadTEDSInfo(int DeviceNo, int Connector, out string[] TedsInfo)
+        {
+            Trace.WriteLine(string.Format("API: ReadTEDSInfo Channel ({0})", (Connector + 1)));
+
+            List<Problem> problems;
+            Sensor sensor = Devices[DeviceNo].ReadTeds(Devices[DeviceNo].Connectors[Connector], out problems);
+            foreach (Problem problem in problems)
+                Trace.WriteLine(string.Format("API: Problem: {0}", problem.Message));
+
+            TedsInfo = new string[0];
+            if (sensor is object)
+                TedsInfo = new[] { sensor.Description, sensor.Category?.Description ?? "", sensor.Unit,
+                    sensor.Factor.ToString(CultureInfo.InvariantCulture), sensor.Offset.ToString(CultureInfo.InvariantCulture) };
+        }
+
+        public void GetUnit(int DeviceNo, int Connector, out string Unit, out double factor, out double offset)
+        {
+            Channel channel = Devices[DeviceNo].Connectors[Connector].Channels[0];
+            var sensor = (channel as AnalogInChannel)?.Sensor;
+            Unit = UnitOf(channel);
+            factor = sensor != null ? sensor.Factor : 1;
+            offset = sensor != null ? sensor.Offset : 0;
+        }
+
+        /// <summary>
+        /// Filter type: one of FilterNames, or "Autofilter".
+        /// </summary>
+        public void GetFilter(int DeviceNo, int Connector, out char[] oFilterType, out int FilterTypeLen, out double Frequency, out double Samplerate)
+        {
+            Signal signal = Devices[DeviceNo].Connectors[Connector].Channels[0].Signals[0];
+            string filterType = signal.AutoFilter ? "Autofilter" : signal.Filter == null ? FilterNames[0] : FilterNames[Array.IndexOf(FilterTypes, signal.Filter.GetType())];
+            oFilterType = filterType.ToCharArray();
+            FilterTypeLen = oFilterType.Length;
+            Frequency = signal.Filter != null ? (double)signal.Filter.CutOffFrequency : 0;
+            Samplerate = (double)signal.SampleRate;
+        }
+
+        /// <summary>
+        /// strFilterType: one of FilterNames or a filter class name; a sample rate of 0 keeps the rate.
+        /// </summary>
+        public void SetFilter(int DeviceNo, int Connector, string strFilterType, double dblFrequency, double dblSamplerate)
+        {
+            int intFiltertype = -1;
+            for (int i = 0; i < FilterTypes.Length; i++)
+                if (FilterNames[i].Equals(strFilterType, StringComparison.OrdinalIgnoreCase) || FilterTypes[i].Name.Equals(strFilterType, StringComparison.OrdinalIgnoreCase))
+                    intFiltertype = i;
+            if (intFiltertype < 0)
+            {
+                Trace.WriteLine(string.Format("API: SetFilter: unknown filter type {0}", strFilterType));
+                return;
+            }
+            Signal signal = Devices[DeviceNo].Connectors[Connector].Channels[0].Signals[0];
+            signal.AutoFilter = false;
+            signal.Filter = (Filter)Activator.CreateInstance(FilterTypes[intFiltertype]);
+            signal.Filter.CutOffFrequency = (decimal)dblFrequency;
+            if (dblSamplerate > 0)
+                signal.SampleRate = (decimal)dblSamplerate;
+            AssignFirstChannel(DeviceNo, Connector, "SetFilter");
+        }
+
+        public void SetChanName(int DeviceNo, int Connector, string ChName, out string ErrorInfo)
+        {
+            Devices[DeviceNo].Connectors[Connector].Channels[0].Name = ChName;
+            ErrorInfo = AssignFirstChannel(DeviceNo, Connector, "SetChanName");
+        }
+
+        /// <summary>
+        /// intFiltertype: 0 NoFilter, 1 Bessel, 2 Butterworth, 3 ButterworthFir, 4 LinearPhase;
+        /// the cutoff frequency stays.
+        /// </summary>
+        public void SetChanFilterType(int DeviceNo, int Connector, int intFiltertype, out string ErrorInfo)
+        {
+            if (intFiltertype < 0 || intFiltertype >= FilterTypes.Length)
+            {
+                ErrorInfo = string.Format("Unknown filter type {0}", intFiltertype);
+                return;
+            }
+            Signal signal = Devices[DeviceNo].Connectors[Connector].Channels[0].Signals[0];
+            decimal frequency = signal.Filter != null ? signal.Filter.CutOffFrequency : 0;
+            signal.Filter = (Filter)Activator.CreateInstance(FilterTypes[intFiltertype]);
+            signal.Filter.CutOffFrequency = frequency;
+            ErrorInfo = AssignFirstChannel(DeviceNo, Connector, "SetChanFilterType");
+        }
+
+        public void SetChanFilterFreq(int DeviceNo, int Connector, int intFrequency, out string ErrorInfo)
+        {
+            Signal signal = Devices[DeviceNo].Connectors[Connector].Channels[0].Signals[0];
+            if (signal.Filter == null)
+                signal.Filter = new NoFilter();
+            signal.Filter.CutOffFrequency = intFrequency;
+            ErrorInfo = AssignFirstChannel(DeviceNo, Connector, "SetChanFilterFreq");
+        }
+
+        public void SetAutoFilter(int DeviceNo, int Connector, bool blnValue)
+        {
+            Devices[DeviceNo].Connectors[Connector].Channels[0].Signals[0].AutoFilter = blnValue;
+            AssignFirstChannel(DeviceNo, Connector, "SetAutoFilter");
+        }
+
+        /// <summary>
+        /// Hands the connector's first channel to the device; returns the first problem's message, else "".
+        /// </summary>
+        private string AssignFirstChannel(int DeviceNo, int Connector, string strCall)
+        {
+            if (intDebug > 0)
+                Trace.WriteLine(string.Format("API: {0} Channel ({1})", strCall, (Connector + 1)));
+
+            List<Problem> problems;
+            Devices[DeviceNo].AssignChannel(Devices[DeviceNo].Connectors[Connector].Channels[0], out problems);
+            foreach (Problem problem in problems)
+                Trace.WriteLine(string.Format("API: Problem in {0}: {1}", strCall, problem.Message));
+            return problems.Count != 0 ? problems[0].Message : "";
         }
 
         public int ConnectDeviceCpp(
@@ -1217,7 +1410,7 @@ namespace MileTra
         }
     }
 
-    class Worker
+    class TraceWorker
     {
         private volatile bool _shouldStop;
 

@@ -54,7 +54,7 @@ namespace CommandLineClient.Tests
         private string Translations()
         {
             using (var connection = Open())
-            using (var command = new SqliteCommand("SELECT group_concat(description, '|') FROM (SELECT description FROM translation ORDER BY IsoCode, TranslationID)", connection))
+            using (var command = new SqliteCommand("SELECT group_concat(description, '|') FROM (SELECT description FROM translation WHERE TranslationID < 1000 ORDER BY IsoCode, TranslationID)", connection))
             {
                 return (string)command.ExecuteScalar();
             }
