@@ -7,12 +7,6 @@ Imports System.Globalization
 Partial Public Class ConfigDialog
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' The ANSI entry point is used, so the text is converted to the system code page before it is
-    ''' sent to the debugger.
-    ''' </summary>
-    Private Declare Sub OutputDebugString Lib "kernel32" Alias "OutputDebugStringA" (ByVal lpOutputString As String)
-
     Private Sub btnAddDevice_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAddDevice.Leave
         ' sender is typed as Object, so BackColor is resolved at run time.
         sender.Backcolor = SystemColors.Control

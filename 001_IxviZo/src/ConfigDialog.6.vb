@@ -1,14 +1,6 @@
 Partial Public Class ConfigDialog  'Code management of SignalConfiguration
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' The ANSI entry point is used for debug output, which is written only when wDebugLevel is
-    ''' above 3.
-    ''' </summary>
-    Private Declare Sub OutputDebugString Lib "kernel32" Alias "OutputDebugStringA" (ByVal lpOutputString As String)
-    'Import all functions and channel properties
-    Private API As MileTra.Exlib
-
     Public Sub RenumberTable()
         For i As Integer = 0 To xtbAusgewSig.RowCount - 1
             ' Column 0 holds a 1-based row number, so row 0 shows 1. Call this again after rows

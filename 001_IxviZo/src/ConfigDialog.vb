@@ -125,7 +125,6 @@ Partial Public Class ConfigDialog
     Dim mItem3 As ToolStripMenuItem
 
     ' Objekt zum Aufbau der Verbindung zum ALE3062-4KBF-PCI
-    Private API As MileTra.Exlib
 
     'List of All connected devices
     '------------------------------------------------------------------

@@ -252,6 +252,8 @@ namespace Seldavik.Api.Common.Entities.Connectors
         public string Name { get; set; }
         public List<Channel> Channels { get; set; } = new List<Channel>();
     }
+
+    public class AnalogInConnector : Connector { }
 }
 
 namespace Seldavik.Api.Common.Entities.Channels

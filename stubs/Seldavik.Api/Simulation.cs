@@ -176,7 +176,8 @@ namespace Seldavik.Api
 
         private Connector Create(ConnectorSettings settings, int index)
         {
-            var connector = new Connector { Name = settings.Name };
+            var connector = settings.Kind == "AnalogIn" ? new AnalogInConnector() : new Connector();
+            connector.Name = settings.Name;
             if (settings.Kind == "CanIn")
             {
                 connector.Channels.AddRange(settings.Signals.Select((s, k) => Create(s, new CanInChannel(), new CanSignal(), index + "/" + k + "/0")));
