@@ -216,10 +216,10 @@ Partial Public Class ConfigDialog
 
     ' Walks the rows backwards so RemoveAt does not shift rows that are still to be checked.
     For intIndex As Integer = xtbAusgewSig.RowCount - 1 To 0 Step -1
-      ' Column 7 holds the IP address, column 11 the port and column 1 the terminal of each
+      ' Column 7 holds the IP address, column 11 the port and column 1 the channel name of each
       ' selected signal.
       If xtbAusgewSig(7, intIndex).Value = aDevice.IPAddress And xtbAusgewSig(11, intIndex).Value = aDevice.Port Then
-        aConnector = aDevice.Connectors.Find(Function(q As Connector) q.strTerminal = xtbAusgewSig(1, intIndex).Value)
+        aConnector = aDevice.Connectors.Find(Function(q As Connector) q.Channelname = xtbAusgewSig(1, intIndex).Value)
         If Not IsNothing(aConnector) Then
           ' Releases the connector so its channel can be selected again.
           aConnector.blnUsed = False

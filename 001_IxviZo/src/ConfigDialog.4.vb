@@ -151,6 +151,7 @@ Partial Public Class ConfigDialog
             xtbAusgewSig(2, intRow).Style.BackColor = Color.White
             xtbAusgewSig(3, intRow).Style.BackColor = Color.White
             xtbAusgewSig(4, intRow).Style.BackColor = Color.White
+            intAktRow = intRow
             ' Set new Backcolor for all not found devices
             If xtbAusgewSig(12, intRow).Value = "quantumx" Then
                 TDevice = Devices.Find(AddressOf FindDeviceIPAddressPortQuantumX)
@@ -370,6 +371,7 @@ Partial Public Class ConfigDialog
         y.AppendChild(_Device)
         ' Loop over all connected channels
         For Objkv = 0 To xtbAusgewSig.RowCount - 1
+            intAktRow = Objkv
             TDevice = Devices.Find(AddressOf FindDeviceAllowSavedDevice)
             If Not IsNothing(TDevice) Then
                 TConnector = TDevice.Connectors.Find(AddressOf FindConnectorAllowSavedDevice)
@@ -476,6 +478,7 @@ Partial Public Class ConfigDialog
         Dim intPort As Integer
         Dim intIndex As Integer
         Dim TDevInTree As Device
+        TAktDevice = TDevice
         If wDebugLevel > 3 Then OutputDebugString("Client: Lib: Device: " & i & " , SerialNumber: " & TDevice.SerialNumber)
         ' For QuantumX the lookup depends on the port: above 5001 it uses the AutoPortFix
         ' predicate, otherwise the QuantumXFix one. The same split is repeated in the reconnect

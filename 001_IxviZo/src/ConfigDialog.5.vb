@@ -297,6 +297,8 @@ Partial Public Class ConfigDialog
             End If
         Next intI
         For intI = 0 To UBound(intZ)
+            strAktDev = xtbAusgewSig(5, intZ(intI)).Value
+            strAktKonnector = xtbAusgewSig(1, intZ(intI)).Value
             TVariable = Devices.Find(AddressOf FindDeviceListname)
             If Not IsNothing(TVariable) Then
                 TConnector = TVariable.Connectors.Find(AddressOf FindConnectorListname)
@@ -508,6 +510,8 @@ Partial Public Class ConfigDialog
         If TDevice.Name = "" Then Exit Sub
 
         Dim tDev As Device
+        TAktDevice = TDevice
+        strAktDev = TDevice.Name
         If TDevice.Family = "quantumx" Then
             If TDevice.Port > 5001 Then
                 tDev = Devices.Find(AddressOf FindDeviceListname)
@@ -542,6 +546,7 @@ Partial Public Class ConfigDialog
         ' table view is always in full view.
         If xtbAusgewSig.RowCount > 0 Then
             For intI = 0 To xtbAusgewSig.RowCount - 1
+                intAktRow = intI
                 TConnector = TDevice.Connectors.Find(AddressOf FindConnectorTermin)
                 If Not IsNothing(TConnector) Then
                     ' A row belongs to this device when its IP address (column 7) and port (column

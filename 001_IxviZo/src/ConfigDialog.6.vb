@@ -380,9 +380,9 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
             Exit Sub
         End If
         Dim intIndex As Integer = xtbAusgewSig.SelectedCells(0).RowIndex
-        ' Column 8 holds the device name and column 1 the channel name. Both are needed to find
-        ' the channel in the tree.
-        Dim tempDevice1 = Devices.Find(Function(t) t.Name = xtbAusgewSig.Item(8, intIndex).Value)
+        ' Column 5 holds the device's serial number and column 1 the channel name. Both are needed
+        ' to find the channel in the tree.
+        Dim tempDevice1 = Devices.Find(Function(t) t.SerialNumber = xtbAusgewSig.Item(5, intIndex).Value)
         If Not IsNothing(tempDevice1) Then
             Dim TempConnector = tempDevice1.Connectors.Find(Function(t) t.Channelname = xtbAusgewSig.Item(1, intIndex).Value)
             If wDebugLevel > 3 Then
@@ -413,7 +413,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         ' Reacts only to column 3, ignores the header row (RowIndex -1), and ignores disabled
         ' filter buttons.
         If e.ColumnIndex = 3 AndAlso e.RowIndex >= 0 AndAlso TryCast(xtbAusgewSig.Item(3, e.RowIndex), DataGridViewDisableButtonCell).Enabled = True Then
-            Dim TD = Devices.Find(Function(t) t.Name = xtbAusgewSig.Item(8, e.RowIndex).Value)
+            Dim TD = Devices.Find(Function(t) t.SerialNumber = xtbAusgewSig.Item(5, e.RowIndex).Value)
             If Not IsNothing(TD) Then
                 Dim tempConn = TD.Connectors.Find(Function(t) t.Channelname = xtbAusgewSig.Item(1, e.RowIndex).Value)
                 If Not IsNothing(tempConn) Then

@@ -90,4 +90,16 @@ Public Class Connector
     Public JSONStringConnector As String
     Public JSONStringChannel As String
 End Class
+
+''' <summary>
+''' Connector.Type values of CAN connectors.
+''' </summary>
+Public Class HBMCANFavorite
+    Public Enum ConnectorTypes
+        CanSensor = 2
+        CanBridge = 3
+        CanModule = 101
+        CanletInSensor = 102
+    End Enum
+End Class
 #End Region

@@ -178,4 +178,92 @@ Partial Public Class ConfigDialog
     Private MyCursor As Cursor
 #End Region
 
+#Region "Suchfunktionen"
+    ' The predicates passed to Find and FindIndex compare with these fields, which their callers
+    ' set: the device and channel names from the tree (btnInListe), the table row and the device
+    ' being added.
+    Private strAktDev As String
+    Private strAktKonnector As String
+    Private intAktRow As Integer
+    Private TAktDevice As Device
+
+    ' Table row intAktRow: 1 channel name, 5 serial number, 6 connector index, 7 IP address, 11 port
+    Private Function FindDevice(ByVal d As Device) As Boolean
+        Return d.SerialNumber = xtbAusgewSig(5, intAktRow).Value AndAlso Not d.blnIsDeleted
+    End Function
+
+    Private Function FindDeviceIPAddressPortQuantumX(ByVal d As Device) As Boolean
+        Return d.IPAddress = xtbAusgewSig(7, intAktRow).Value AndAlso d.Port = xtbAusgewSig(11, intAktRow).Value
+    End Function
+
+    ' Deleted devices stay in the XML, so the rows of their channels are saved as well.
+    Private Function FindDeviceAllowSavedDevice(ByVal d As Device) As Boolean
+        Return d.SerialNumber = xtbAusgewSig(5, intAktRow).Value
+    End Function
+
+    Private Function FindConnector(ByVal c As Connector) As Boolean
+        Return c.Channelname = xtbAusgewSig(1, intAktRow).Value
+    End Function
+
+    Private Function FindConnectorOnly(ByVal c As Connector) As Boolean
+        Return c.Connectorindex = xtbAusgewSig(6, intAktRow).Value
+    End Function
+
+    Private Function FindConnectorDifferentiated(ByVal c As Connector) As Boolean
+        Return FindConnector(c) AndAlso FindConnectorOnly(c)
+    End Function
+
+    ' The connector that now sits where the row's channel was
+    Private Function FindConnectorRemoved(ByVal c As Connector) As Boolean
+        Return FindConnectorOnly(c)
+    End Function
+
+    Private Function FindConnectorAllowSavedDevice(ByVal c As Connector) As Boolean
+        Return FindConnector(c)
+    End Function
+
+    Private Function FindConnectorTermin(ByVal c As Connector) As Boolean
+        Return FindConnector(c)
+    End Function
+
+    ' A device is listed in the tree under its name and in the table under its serial number.
+    Private Function FindDeviceListname(ByVal d As Device) As Boolean
+        Return d.Name = strAktDev OrElse d.SerialNumber = strAktDev
+    End Function
+
+    Private Function FindConnectorListname(ByVal c As Connector) As Boolean
+        Return c.Channelname = strAktKonnector
+    End Function
+
+    ' Device TAktDevice
+    Private Function FindDeviceSerialNumberQuantumX(ByVal d As Device) As Boolean
+        Return d.SerialNumber = TAktDevice.SerialNumber
+    End Function
+
+    ' A QuantumX base has the fixed port 5001, a module a port above it that the device assigns.
+    Private Function FindDeviceSerialNumberQuantumXFix(ByVal d As Device) As Boolean
+        Return FindDeviceSerialNumberQuantumX(d) AndAlso d.Port <= 5001
+    End Function
+
+    Private Function FindDeviceSerialNumberAutoPortFix(ByVal d As Device) As Boolean
+        Return FindDeviceSerialNumberQuantumX(d) AndAlso d.Port > 5001
+    End Function
+
+    Private Function FindDeviceNumberIP(ByVal d As Device) As Boolean
+        Return FindDeviceSerialNumberQuantumX(d) AndAlso d.IPAddress = TAktDevice.IPAddress
+    End Function
+
+    Private Function FindAnySimilarDevice(ByVal d As Device) As Boolean
+        Return FindDeviceSerialNumberQuantumX(d) OrElse d.Name = TAktDevice.Name OrElse (d.IPAddress = TAktDevice.IPAddress AndAlso d.Port = TAktDevice.Port)
+    End Function
+
+    Private Function FindDeviceIndex(ByVal d As Device) As Boolean
+        Return d.DeviceIndex = TAktDevice.DeviceIndex
+    End Function
+
+    Private Function FindDeviceIndexExclusive(ByVal d As Device) As Boolean
+        Return FindDeviceIndex(d) AndAlso d IsNot TAktDevice
+    End Function
+#End Region
+
 End Class

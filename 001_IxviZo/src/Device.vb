@@ -62,6 +62,7 @@ Public Class Device
         '------------------------------
 
         API.GetConnectors(DeviceNo, astrLconnectors, Ergebnis, AbtastrateArray, GefiltertesErgebnis)
+        SupportedRates = AbtastrateArray.Take(GefiltertesErgebnis).ToList()
         ' A result count of zero or less leaves Connectors empty.
         If (Ergebnis > 0) Then
             For i = 0 To Ergebnis

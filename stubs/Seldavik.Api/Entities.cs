@@ -92,6 +92,19 @@ namespace Seldavik.Api.Common.Entities
             return Simulation?.Settings.SampleRates.ToList() ?? new List<decimal>();
         }
 
+        /// <summary>
+        /// One filter for each type and cutoff frequency the device offers.
+        /// </summary>
+        public List<Filter> GetSupportedFilters(Signal signal)
+        {
+            return Simulation.Settings.Filters.SelectMany(f => f.Value.Select(frequency =>
+            {
+                var filter = (Filter)System.Activator.CreateInstance(typeof(Filter).Assembly.GetType(typeof(Filter).Namespace + "." + f.Key));
+                filter.CutOffFrequency = frequency;
+                return filter;
+            })).ToList();
+        }
+
         public void WriteTeds(Connector connector, out List<Problem> problems, Sensor sensor, object teds, object options)
         {
             problems = new List<Problem>();
