@@ -292,6 +292,11 @@ Partial Public Class ConfigDialog
 
         Dim declaration As XmlDeclaration = xmlDoc.CreateXmlDeclaration("1.0", "UTF-8", Nothing)
         Dim root As XmlElement = xmlDoc.CreateElement("Measurement")
+        ' A new file starts with the declaration and the Measurement root.
+        If xmlDoc.DocumentElement Is Nothing Then
+            xmlDoc.AppendChild(declaration)
+            xmlDoc.AppendChild(root)
+        End If
 
         ' Delete old nodes
         _Node = xmlDoc.SelectNodes("/Measurement")
