@@ -71,7 +71,7 @@ namespace MileTra.Tests
         public void ScanListsTheDevicesOfTheFamiliesAsked()
         {
             _api.Scan("all", out string[,] devices, out int nrOfDevices);
-            Assert.Equal(new[] { "MGC-Labor", "PMX-Wand", "QX-Basis", "QX-Modul" }, Enumerable.Range(0, nrOfDevices).Select(i => devices[i, 0].Trim()));
+            Assert.Equal(new[] { "MGC-Labor", "PMX-Halle", "PMX-Wand", "QX-Basis", "QX-Modul" }, Enumerable.Range(0, nrOfDevices).Select(i => devices[i, 0].Trim()));
 
             _api.Scan("QuantumX", out devices, out nrOfDevices);
             Assert.Equal(2, nrOfDevices);
@@ -327,7 +327,7 @@ namespace MileTra.Tests
             Trace.Listeners.Add(listener);
             _api.SetDebugLevel(1);
             _api.SetVirtualChannels(1);
-            _api.Scan("pmx", out string[,] devices, out int nrOfDevices);
+            _api.Scan("mgcplus", out string[,] devices, out int nrOfDevices);
             Trace.Listeners.Remove(listener);
             Assert.Contains("API: Found 1 Device", trace.ToString());
 

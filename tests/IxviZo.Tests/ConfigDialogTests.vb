@@ -1,0 +1,143 @@
+Imports System.Xml
+
+''' <summary>
+''' ConfigDialog as the host shows it, over the sample device file.
+''' </summary>
+Public Class ConfigDialogTests
+    Implements IDisposable
+
+    Private ReadOnly _xml As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+
+    Public Sub New()
+        Driver.Init()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If IO.File.Exists(_xml) Then IO.File.Delete(_xml)
+    End Sub
+
+    Private Function Show(ByVal driver As Driver) As Integer
+        Dim ret As Integer = 99
+        Dim dialog As Object = CreateObject("IxviZo.ConfigDialog")
+        driver.Run(Sub() dialog.ShowConfigDialog(0, _xml, "Block1", ret, 1, 0))
+        Return ret
+    End Function
+
+    Private Shared Function Tree(ByVal f As Form) As TreeNodeCollection
+        Return CType(f, ConfigDialog).treeVerfSig.Nodes("R").Nodes
+    End Function
+
+    Private Shared Function Table(ByVal f As Form) As String()
+        Dim grid As DataGridView = CType(f, ConfigDialog).xtbAusgewSig
+        Return Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid(0, r).Value) & ":" & CStr(grid(1, r).Value)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Scans, picks the scan tree's node that starts with deviceText and adds it.
+    ''' </summary>
+    Private Shared Function Scan(ByVal driver As Driver, ByVal family As Integer, ByVal deviceText As String) As Driver
+        Return driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
+            .On("ScanDialogue", Sub(f)
+                                    Dim dialog As ScanDialogue = CType(f, ScanDialogue)
+                                    dialog.cbxFamily.SelectedIndex = family
+                                    Dim node As TreeNode = dialog.MultiSelectTreeView1.Nodes("R").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(deviceText))
+                                    dialog.MultiSelectTreeView1.SelectedNode = node
+                                    dialog.btnAdd.PerformClick()
+                                End Sub)
+    End Function
+
+    ''' <summary>
+    ''' Selects the channel node "V" + name of the device node "D" + device and moves it into the table.
+    ''' </summary>
+    Private Shared Sub MoveIn(ByVal f As Form, ByVal device As String, ByVal channel As String)
+        Dim dialog As ConfigDialog = CType(f, ConfigDialog)
+        dialog.treeVerfSig.SelectedNode = dialog.treeVerfSig.Nodes("R").Nodes("D" & device).Nodes("V" & channel)
+        dialog.btnInListe.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub NewFileOpensEmptyCancelReturnsMinus2ConfigureDevicesReturns5()
+        Dim devices As Integer = -1
+        Assert.Equal(-2, Show(New Driver().On("ConfigDialog", Sub(f)
+                                                                 devices = Tree(f).Count
+                                                                 CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                                             End Sub)))
+        Assert.Equal(0, devices)
+        Assert.False(IO.File.Exists(_xml))
+
+        Dim driver As New Driver
+        driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnConfigDevices.PerformClick()).Answer(DialogResult.Yes)
+        Assert.Equal(5, Show(driver))
+    End Sub
+
+    <Fact>
+    Public Sub ScanGroupsQuantumXModulesAndRefusesANameAlreadyInTheTree()
+        Dim scanTree As String() = Nothing
+        Dim devices As String() = Nothing
+        Dim driver As Driver = Scan(New Driver(), 0, "QX-Basis")
+        driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
+              .On("ScanDialogue", Sub(f)
+                                      Dim dialog As ScanDialogue = CType(f, ScanDialogue)
+                                      Dim root As TreeNode = dialog.MultiSelectTreeView1.Nodes("R")
+                                      scanTree = root.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & "/" & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Text))).ToArray()
+                                      dialog.MultiSelectTreeView1.SelectedNode = root.Nodes(0)
+                                      dialog.btnAdd.PerformClick()
+                                  End Sub) _
+              .Answer(DialogResult.OK) _
+              .On("ScanDialogue", Sub(f) CType(f, ScanDialogue).btnAbbrechen.PerformClick()) _
+              .On("ConfigDialog", Sub(f)
+                                      devices = Tree(f).Cast(Of TreeNode)().Select(Function(n) n.Name & "/" & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Name))).ToArray()
+                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                  End Sub)
+        Assert.Equal(-2, Show(driver))
+        Assert.Equal(New String() {"QX-Basis (127.0.0.11, QX0001)/QX-Modul (QX0002)"}, scanTree)
+        Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg23"), driver.Messages.Single())
+        Assert.Equal(New String() {"DQX-Basis/VKraft,VWeg,VTaster,CCAN-In", "DQX-Modul/VDehnung"}, devices)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelsMovedIntoTheTableAreSavedAndComeBackOnTheNextOpening()
+        Dim rows As String() = Nothing
+        Dim connectText As String = Nothing
+        Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
+        driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
+              .On("DeviceConfig", Sub(f)
+                                      Dim dialog As DeviceConfig = CType(f, DeviceConfig)
+                                      dialog.ebxIPAddress.Text = "127.0.0.99"
+                                      dialog.btnConnect.PerformClick()
+                                      connectText = dialog.txtConnect.Text
+                                      dialog.ebxIPAddress.Text = "127.0.0.14"
+                                      dialog.btnOk.PerformClick()
+                                  End Sub) _
+              .On("ConfigDialog", Sub(f)
+                                      Dim dialog As ConfigDialog = CType(f, ConfigDialog)
+                                      MoveIn(f, "PMX-Wand", "Druck")
+                                      MoveIn(f, "PMX-Halle", "Temperatur Halle")
+                                      MoveIn(f, "PMX-Halle", "Tor")
+                                      dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 2)
+                                      dialog.btnAuf.PerformClick()
+                                      dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 0)
+                                      dialog.btnAusListe.PerformClick()
+                                      rows = Table(f)
+                                      dialog.btnOk.PerformClick()
+                                  End Sub)
+        Assert.Equal(0, Show(driver))
+        Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Txt5"), connectText)
+        Assert.Equal(New String() {"1:Tor", "2:Temperatur Halle"}, rows)
+
+        Dim xml As New XmlDocument
+        xml.Load(_xml)
+        Assert.Equal(New String() {"Tor", "Temperatur Halle"}, xml.SelectNodes("/Measurement/MeasurementChannel").Cast(Of XmlElement)().Select(Function(e) e.GetAttribute("Name")))
+        Assert.Equal("Bessel", CType(xml.SelectNodes("/Measurement/MeasurementChannel")(1), XmlElement).GetAttribute("FilterType"))
+        Assert.Equal("1", CType(xml.SelectSingleNode("/Measurement/Device"), XmlElement).GetAttribute("SupRate1"))
+
+        Dim devices As String() = Nothing
+        Assert.Equal(-2, Show(New Driver().On("ConfigDialog", Sub(f)
+                                                                 devices = Tree(f).Cast(Of TreeNode)().Select(Function(n) n.Name).ToArray()
+                                                                 rows = Table(f)
+                                                                 CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                                             End Sub)))
+        Assert.Equal(New String() {"DPMX-Wand", "DPMX-Halle"}, devices)
+        Assert.Equal(New String() {"1:Tor", "2:Temperatur Halle"}, rows)
+    End Sub
+End Class
