@@ -152,7 +152,7 @@ Partial Public Class FilterConfig
         End If
         blnOk = True
         TempDevice.AssignChannel(TempConnector.Channels(0), problems)
-        If problems.Count > 0 Then
+        If Seldavik.Api.Common.Entities.Problems.ProblemExtensions.HasError(problems) Then
             txtError.Text = "Fehler: " & problems(0).Message
             txtError.Visible = True
             Exit Sub

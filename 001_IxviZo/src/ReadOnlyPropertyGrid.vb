@@ -27,7 +27,8 @@ Public Class ReadOnlyPropertyGrid
             ' Adding ReadOnlyAttribute through TypeDescriptor affects only this instance, leaving
             ' its class unchanged.
             TypeDescriptor.AddAttributes(obj, New Attribute() {New ReadOnlyAttribute(_readOnly)})
-            Me.Refresh()
+            ' Invalidate redraws; Mono's Refresh selects the objects anew and so calls back here.
+            Me.Invalidate()
         End If
     End Sub
 End Class

@@ -99,6 +99,7 @@ Public Class ConfigDialogTests
     Public Sub ChannelsMovedIntoTheTableAreSavedAndComeBackOnTheNextOpening()
         Dim rows As String() = Nothing
         Dim connectText As String = Nothing
+        Dim digitalFilter As String = Nothing
         Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
         driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
               .On("DeviceConfig", Sub(f)
@@ -114,6 +115,7 @@ Public Class ConfigDialogTests
                                       MoveIn(f, "PMX-Wand", "Druck")
                                       MoveIn(f, "PMX-Halle", "Temperatur Halle")
                                       MoveIn(f, "PMX-Halle", "Tor")
+                                      digitalFilter = FilterCell(f, 2)
                                       dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 2)
                                       dialog.btnAuf.PerformClick()
                                       dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 0)
@@ -124,6 +126,7 @@ Public Class ConfigDialogTests
         Assert.Equal(0, Show(driver))
         Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Txt5"), connectText)
         Assert.Equal(New String() {"1:Tor", "2:Temperatur Halle"}, rows)
+        Assert.Equal("n.a.", digitalFilter)
 
         Dim xml As New XmlDocument
         xml.Load(_xml)
@@ -139,5 +142,60 @@ Public Class ConfigDialogTests
                                                              End Sub)))
         Assert.Equal(New String() {"DPMX-Wand", "DPMX-Halle"}, devices)
         Assert.Equal(New String() {"1:Tor", "2:Temperatur Halle"}, rows)
+    End Sub
+
+    Private Shared Sub ClickFilterCell(ByVal f As Form, ByVal row As Integer)
+        f.GetType().GetMethod("xtbAusgewSig_CellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {Nothing, New DataGridViewCellEventArgs(3, row)})
+    End Sub
+
+    Private Shared Function FilterCell(ByVal f As Form, ByVal row As Integer) As String
+        Return CStr(CType(f, ConfigDialog).xtbAusgewSig(3, row).Value)
+    End Function
+
+    ''' <summary>
+    ''' Notes what FilterConfig shows, chooses a filter type (and frequency), presses Ok or Abbrechen.
+    ''' </summary>
+    Private Shared Function Choose(ByVal shown As List(Of String), ByVal type As String, ByVal frequency As String, ByVal ok As Boolean) As Action(Of Form)
+        Return Sub(f)
+                   Dim dialog As FilterConfig = CType(f, FilterConfig)
+                   shown.Add(dialog.cbxType.Text & "@" & dialog.cbxFilterFreq.Text)
+                   dialog.cbxType.SelectedIndex = dialog.cbxType.Items.IndexOf(type)
+                   shown.Add(String.Join(",", dialog.cbxFilterFreq.Items.Cast(Of String)()))
+                   If frequency IsNot Nothing Then dialog.cbxFilterFreq.SelectedIndex = dialog.cbxFilterFreq.Items.IndexOf(frequency)
+                   If ok Then dialog.btnOk.PerformClick() Else dialog.btnAbbrechen.PerformClick()
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub FilterCellOpensFilterConfigAndTheRowShowsTheChosenFilter()
+        Dim cells As New List(Of String)
+        Dim shown As New List(Of String)
+        Dim nextCell As Action(Of Form) = Sub(f)
+                                              cells.Add(FilterCell(f, 0))
+                                              ClickFilterCell(f, 0)
+                                          End Sub
+        Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
+        driver.On("ConfigDialog", Sub(f)
+                                      MoveIn(f, "PMX-Wand", "Druck")
+                                      nextCell(f)
+                                  End Sub) _
+              .On("FilterConfig", Choose(shown, "IIR Butterworth", "10", True)) _
+              .On("ConfigDialog", nextCell) _
+              .On("FilterConfig", Choose(shown, "IIR Bessel", "100", False)) _
+              .On("ConfigDialog", nextCell) _
+              .On("FilterConfig", Choose(shown, "Autofilter", Nothing, True)) _
+              .On("ConfigDialog", nextCell) _
+              .On("FilterConfig", Choose(shown, "IIR Butterworth", "100", True)) _
+              .On("ConfigDialog", Sub(f)
+                                      cells.Add(FilterCell(f, 0))
+                                      CType(f, ConfigDialog).btnOk.PerformClick()
+                                  End Sub)
+        Assert.Equal(0, Show(driver))
+        Assert.Equal(New String() {"LinearPhase@100Hz", "Butterworth@10Hz", "Butterworth@10Hz", "Autofilter", "Butterworth@100Hz"}, cells)
+        Assert.Equal(New String() {"Kein Filter@", "10,100", "IIR Butterworth@10", "10,100", "IIR Butterworth@10", "", "Autofilter@", "10,100"}, shown)
+        Dim xml As New XmlDocument
+        xml.Load(_xml)
+        Dim channel As XmlElement = CType(xml.SelectSingleNode("/Measurement/MeasurementChannel"), XmlElement)
+        Assert.Equal("Butterworth/100/False", channel.GetAttribute("FilterType") & "/" & channel.GetAttribute("FilterFrequency") & "/" & channel.GetAttribute("UseAutofilter"))
     End Sub
 End Class
