@@ -144,7 +144,7 @@ Partial Public Class ConfigDialog
     Dim aDevice As Device
 
     If mItem.Text = mItem1.Text Then
-      ' Device node names are one leading character followed by "IPAddress;Port". Stripping that
+      ' Device node names are one leading character followed by the device name. Stripping that
       ' character gives the key that replaces "{}" in the message and is matched against Devices.
       If MsgBox(Replace(MeldungAktual("Msg1"), "{}", Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1)), vbQuestion + vbYesNo, "") = vbYes Then
         RemoveDevice(treeVerfSig.SelectedNode)
@@ -174,9 +174,8 @@ Partial Public Class ConfigDialog
       Dim strOldIP As String
 
       aDevice = New Device
-      ' Finds the device whose "IPAddress;Port" equals the node key. If none matches, nothing
-      ' changes.
-      aDevice = Devices.Find(Function(q As Device) q.IPAddress & ";" & CStr(q.Port) = Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1))
+      ' Finds the device whose name equals the node key. If none matches, nothing changes.
+      aDevice = Devices.Find(Function(q As Device) q.Name = Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1))
       If Not IsNothing(aDevice) Then
         ' Die aktuelle IP-Adresse wird als Vorgabe im Input Dialog für die neue IP-Adresse angezeigt.
         strOldIP = aDevice.IPAddress
@@ -194,7 +193,7 @@ Partial Public Class ConfigDialog
   Private Sub DeleteDevice(ByVal DeviceNode As TreeNode)
     Dim aDevice As Device
     aDevice = New Device
-    aDevice = Devices.Find(Function(q As Device) q.IPAddress & ";" & CStr(q.Port) = Microsoft.VisualBasic.Right(DeviceNode.Name, Len(DeviceNode.Name) - 1))
+    aDevice = Devices.Find(Function(q As Device) q.Name = Microsoft.VisualBasic.Right(DeviceNode.Name, Len(DeviceNode.Name) - 1))
     If Not IsNothing(aDevice) Then
       DeviceNode.Nodes.Clear()
       aDevice.blnIsDeleted = True
@@ -212,7 +211,7 @@ Partial Public Class ConfigDialog
     aVariable = New Variable
     aConnector = New Connector
 
-    aDevice = Devices.Find(Function(q As Device) q.IPAddress & ";" & CStr(q.Port) = Microsoft.VisualBasic.Right(DeviceNode.Name, Len(DeviceNode.Name) - 1))
+    aDevice = Devices.Find(Function(q As Device) q.Name = Microsoft.VisualBasic.Right(DeviceNode.Name, Len(DeviceNode.Name) - 1))
 
     ' Walks the rows backwards so RemoveAt does not shift rows that are still to be checked.
     For intIndex As Integer = xtbAusgewSig.RowCount - 1 To 0 Step -1

@@ -33,15 +33,16 @@ Public Class ConfigDialogTests
     End Function
 
     ''' <summary>
-    ''' Scans, picks the scan tree's node that starts with deviceText and adds it.
+    ''' Scans, picks the scan tree's nodes that start with the deviceTexts and adds them.
     ''' </summary>
-    Private Shared Function Scan(ByVal driver As Driver, ByVal family As Integer, ByVal deviceText As String) As Driver
+    Private Shared Function Scan(ByVal driver As Driver, ByVal family As Integer, ByVal ParamArray deviceTexts As String()) As Driver
         Return driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
             .On("ScanDialogue", Sub(f)
                                     Dim dialog As ScanDialogue = CType(f, ScanDialogue)
                                     dialog.cbxFamily.SelectedIndex = family
-                                    Dim node As TreeNode = dialog.MultiSelectTreeView1.Nodes("R").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(deviceText))
-                                    dialog.MultiSelectTreeView1.SelectedNode = node
+                                    Dim nodes As List(Of TreeNode) = dialog.MultiSelectTreeView1.Nodes("R").Nodes.Cast(Of TreeNode)().Where(Function(n) deviceTexts.Any(Function(t) n.Text.StartsWith(t))).ToList()
+                                    dialog.MultiSelectTreeView1.SelectedNode = nodes(0)
+                                    nodes.ForEach(AddressOf dialog.MultiSelectTreeView1.SelectNode)
                                     dialog.btnAdd.PerformClick()
                                 End Sub)
     End Function
@@ -100,6 +101,7 @@ Public Class ConfigDialogTests
         Dim rows As String() = Nothing
         Dim connectText As String = Nothing
         Dim digitalFilter As String = Nothing
+        Dim searched As Drawing.Color
         Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
         driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
               .On("DeviceConfig", Sub(f)
@@ -116,6 +118,9 @@ Public Class ConfigDialogTests
                                       MoveIn(f, "PMX-Halle", "Temperatur Halle")
                                       MoveIn(f, "PMX-Halle", "Tor")
                                       digitalFilter = FilterCell(f, 2)
+                                      dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 1)
+                                      dialog.btnSearchChannel.PerformClick()
+                                      searched = Tree(f)("DPMX-Halle").Nodes("VTemperatur Halle").BackColor
                                       dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 2)
                                       dialog.btnAuf.PerformClick()
                                       dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 0)
@@ -127,6 +132,7 @@ Public Class ConfigDialogTests
         Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Txt5"), connectText)
         Assert.Equal(New String() {"1:Tor", "2:Temperatur Halle"}, rows)
         Assert.Equal("n.a.", digitalFilter)
+        Assert.Equal(Drawing.Color.Yellow, searched)
 
         Dim xml As New XmlDocument
         xml.Load(_xml)
@@ -197,5 +203,55 @@ Public Class ConfigDialogTests
         xml.Load(_xml)
         Dim channel As XmlElement = CType(xml.SelectSingleNode("/Measurement/MeasurementChannel"), XmlElement)
         Assert.Equal("Butterworth/100/False", channel.GetAttribute("FilterType") & "/" & channel.GetAttribute("FilterFrequency") & "/" & channel.GetAttribute("UseAutofilter"))
+    End Sub
+    Private Shared Sub ContextMenu(ByVal f As Form, ByVal device As String, ByVal item As String)
+        Dim dialog As ConfigDialog = CType(f, ConfigDialog)
+        dialog.treeVerfSig.SelectedNode = dialog.treeVerfSig.Nodes("R").Nodes("D" & device)
+        f.GetType().GetMethod("ContextMenu_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {Driver.Field(f, item), EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub ContextMenuChangesTheIpAndDeletesADeviceAfterWhichScanIsRefused()
+        Dim nodeText As String = Nothing
+        Dim deletedColor As Drawing.Color
+        Dim rows As String() = Nothing
+        Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand", "PMX-Halle")
+        driver.On("ConfigDialog", Sub(f)
+                                      MoveIn(f, "PMX-Wand", "Druck")
+                                      MoveIn(f, "PMX-Halle", "Tor")
+                                      MoveIn(f, "PMX-Wand", "Druck")
+                                  End Sub) _
+              .Answer(DialogResult.OK) _
+              .On("ConfigDialog", Sub(f) ContextMenu(f, "PMX-Halle", "mItem3")) _
+              .On("Form", Sub(f)
+                                      f.Controls.OfType(Of TextBox)().Single().Text = "127.0.0.15"
+                                      f.AcceptButton.PerformClick()
+                                  End Sub) _
+              .On("ConfigDialog", Sub(f)
+                                      nodeText = Tree(f)("DPMX-Halle").Text
+                                      CType(f, ConfigDialog).treeVerfSig.SelectedNode = Tree(f)(0).Parent
+                                      CType(f, ConfigDialog).btnRefresh.PerformClick()
+                                  End Sub) _
+              .Answer(DialogResult.Yes) _
+              .Answer(DialogResult.OK) _
+              .Answer(DialogResult.OK) _
+              .On("ConfigDialog", Sub(f) ContextMenu(f, "PMX-Wand", "mItem2")) _
+              .Answer(DialogResult.Yes) _
+              .On("ConfigDialog", Sub(f)
+                                      deletedColor = Tree(f)("DPMX-Wand").ForeColor
+                                      rows = Table(f)
+                                      CType(f, ConfigDialog).btnScan.PerformClick()
+                                  End Sub) _
+              .Answer(DialogResult.OK) _
+              .On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnOk.PerformClick())
+        Assert.Equal(0, Show(driver))
+        Assert.Equal("PMX-Halle (IP: 127.0.0.15)", nodeText)
+        Assert.Equal(Drawing.Color.Red, deletedColor)
+        Assert.Equal(New String() {"1:Tor"}, rows)
+        Dim resources = Global.IxviZo.My.Resources.ResourceManager
+        Assert.Equal(New String() {resources.GetString("Msg8") & vbCrLf & "Druck", resources.GetString("Msg11"), resources.GetString("Msg5").Replace("{}", "PMX-Halle(127.0.0.15)"), resources.GetString("Msg10") & vbCrLf & "PMX-Halle", resources.GetString("Msg3").Replace("{}", "PMX-Wand"), resources.GetString("Disabled")}, driver.Messages)
+        Dim xml As New XmlDocument
+        xml.Load(_xml)
+        Assert.Equal("PMX-Wand", CType(xml.SelectSingleNode("/Measurement/DeleteDevice"), XmlElement).GetAttribute("Device"))
     End Sub
 End Class
