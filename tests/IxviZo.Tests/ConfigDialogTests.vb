@@ -211,14 +211,17 @@ Public Class ConfigDialogTests
     End Sub
 
     <Fact>
-    Public Sub ContextMenuChangesTheIpAndDeletesADeviceAfterWhichScanIsRefused()
+    Public Sub DuplicatesAreRefusedOrRenamedContextMenuChangesIpAndDeletesThenScanIsRefused()
         Dim nodeText As String = Nothing
         Dim deletedColor As Drawing.Color
+        Dim signalName As String = Nothing
         Dim rows As String() = Nothing
         Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand", "PMX-Halle")
         driver.On("ConfigDialog", Sub(f)
                                       MoveIn(f, "PMX-Wand", "Druck")
+                                      CType(f, ConfigDialog).xtbAusgewSig(2, 0).Value = "Tor"
                                       MoveIn(f, "PMX-Halle", "Tor")
+                                      signalName = CStr(CType(f, ConfigDialog).xtbAusgewSig(2, 1).Value)
                                       MoveIn(f, "PMX-Wand", "Druck")
                                   End Sub) _
               .Answer(DialogResult.OK) _
@@ -245,6 +248,7 @@ Public Class ConfigDialogTests
               .Answer(DialogResult.OK) _
               .On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnOk.PerformClick())
         Assert.Equal(0, Show(driver))
+        Assert.Equal("Tor_1", signalName)
         Assert.Equal("PMX-Halle (IP: 127.0.0.15)", nodeText)
         Assert.Equal(Drawing.Color.Red, deletedColor)
         Assert.Equal(New String() {"1:Tor"}, rows)
