@@ -97,12 +97,7 @@ namespace Seldavik.Api.Common.Entities
         /// </summary>
         public List<Filter> GetSupportedFilters(Signal signal)
         {
-            return Simulation.Settings.Filters.SelectMany(f => f.Value.Select(frequency =>
-            {
-                var filter = (Filter)System.Activator.CreateInstance(typeof(Filter).Assembly.GetType(typeof(Filter).Namespace + "." + f.Key));
-                filter.CutOffFrequency = frequency;
-                return filter;
-            })).ToList();
+            return Simulation.Settings.Filters.SelectMany(f => f.Value.Select(frequency => Filter.Create(f.Key, frequency))).ToList();
         }
 
         public void WriteTeds(Connector connector, out List<Problem> problems, Sensor sensor, object teds, object options)
@@ -332,6 +327,16 @@ namespace Seldavik.Api.Common.Entities.Filters
     public abstract class Filter
     {
         public decimal CutOffFrequency { get; set; }
+
+        /// <summary>
+        /// A filter of the class named typeName in this namespace.
+        /// </summary>
+        internal static Filter Create(string typeName, decimal cutOffFrequency)
+        {
+            var filter = (Filter)System.Activator.CreateInstance(typeof(Filter).Assembly.GetType(typeof(Filter).Namespace + "." + typeName));
+            filter.CutOffFrequency = cutOffFrequency;
+            return filter;
+        }
     }
 
     public class NoFilter : Filter { }

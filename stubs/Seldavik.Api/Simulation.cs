@@ -201,8 +201,7 @@ namespace Seldavik.Api
             signal.Name = settings.Name;
             signal.Unit = settings.Unit;
             signal.SampleRate = settings.SampleRate;
-            signal.Filter = (Filter)Activator.CreateInstance(typeof(Filter).Assembly.GetType(typeof(Filter).Namespace + "." + settings.Filter));
-            signal.Filter.CutOffFrequency = settings.FilterFrequency;
+            signal.Filter = Filter.Create(settings.Filter, settings.FilterFrequency);
             if (!(signal is AnalogOutSignal) && !(channel is DigitalOutChannel))
             {
                 _waveforms[key] = settings.Waveform;
