@@ -62,13 +62,13 @@ Namespace Tools
             MyBase.OnNodeMouseClick(e)
         End Sub
 
+        ' Only the nodes in SelectedNodes are drawn highlighted, the TreeView's own SelectedNode too.
         Protected Overrides Sub OnDrawNode(ByVal e As DrawTreeNodeEventArgs)
-            If _selectedNodes.Contains(e.Node) Then
-                e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
-                TextRenderer.DrawText(e.Graphics, e.Node.Text, If(e.Node.NodeFont, Font), e.Bounds, SystemColors.HighlightText, TextFormatFlags.VerticalCenter)
-            Else
-                e.DrawDefault = True
-            End If
+            Dim blnSelected As Boolean = _selectedNodes.Contains(e.Node)
+            Using brush As New SolidBrush(If(blnSelected, SystemColors.Highlight, BackColor))
+                e.Graphics.FillRectangle(brush, e.Bounds)
+            End Using
+            TextRenderer.DrawText(e.Graphics, e.Node.Text, If(e.Node.NodeFont, Font), e.Bounds, If(blnSelected, SystemColors.HighlightText, ForeColor), TextFormatFlags.VerticalCenter)
             MyBase.OnDrawNode(e)
         End Sub
     End Class
