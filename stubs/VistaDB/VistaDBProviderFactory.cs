@@ -112,10 +112,8 @@ namespace VistaDB.Provider
                 {
                     result.Append(';');
                 }
-                if (result.Length > 0 || line.Length > 0)
-                {
-                    result.Append(result.Length > 0 ? "\n" : "").Append(line);
-                }
+                result.Append(line).Append('\n');
+                // an odd number of quotes opens or closes a string literal
                 inString ^= line.Split('\'').Length % 2 == 0;
             }
             return result.ToString();
