@@ -18,7 +18,7 @@ Module Host
 
         Dim device As New IxviZo.Device With {.Name = "PMX-Wand", .IPAddress = "127.0.0.12", .Family = "pmx", .DeviceIndex = 1}
         Dim connector As New IxviZo.Connector With {.Channelname = "Druck", .Connectorindex = 0}
-        Dim sensorDB As New Seldavik.Api.SensorDB.SensorDBManager("de", "Data Source=" & args(3), "System.Data.VistaDB5")
+        Dim sensorDB As Seldavik.Api.SensorDB.ISensorDB = New Seldavik.Api.SensorDB.SensorDBManager("de", "Data Source=" & args(3), "System.Data.VistaDB5")
         ret = New IxviZo.ChannelConfig().ShowChannelConfigDialog(device, New List(Of IxviZo.Device) From {device}, connector, sensorDB, True, False, CInt(args(2)))
         Console.WriteLine("ShowChannelConfigDialog: " & ret & If(ret = 0, ", unit " & device.Connectors(0).Sensor.EngineeringUnit, ""))
     End Sub

@@ -32,7 +32,7 @@ Public Class ChannelConfigTests
         device.Family = "pmx"
         device.DeviceIndex = 1
         Dim connector As New Connector With {.Channelname = "Druck", .Connectorindex = 0}
-        Dim sensorDB As New Seldavik.Api.SensorDB.SensorDBManager("de", "Data Source=" & _database, "System.Data.VistaDB5")
+        Dim sensorDB As Seldavik.Api.SensorDB.ISensorDB = New Seldavik.Api.SensorDB.SensorDBManager("de", "Data Source=" & _database, "System.Data.VistaDB5")
         Dim ret As Integer = 99
         driver.Run(Sub() ret = New ChannelConfig().ShowChannelConfigDialog(device, New List(Of Device) From {device}, connector, sensorDB, True, False, 0))
         Return ret
