@@ -134,17 +134,18 @@ Partial Public Class ConfigDialog
                         cbxSaveFilter.Checked = True
                     End If
                 Case "Device"
-                    ' A missing IPAddress attribute makes GetNamedItem return Nothing, and
-                    ' .Value throws.
+                    ' A device is known by IP address and port, as a QuantumX module shares its
+                    ' base's IP. A missing IPAddress or Port attribute makes GetNamedItem return
+                    ' Nothing, and .Value throws.
                     oDev = Devices.Find(Function(oD) _
-                                  oD.IPAddress = objENode.Attributes.GetNamedItem("IPAddress").Value)
+                                  oD.IPAddress = objENode.Attributes.GetNamedItem("IPAddress").Value And oD.Port = objENode.Attributes.GetNamedItem("Port").Value)
 
                     If wDebugLevel > 3 Then
                         OutputDebugString("objENode.Attributes.GetNamedItem('IPAddress').Value: " & objENode.Attributes.GetNamedItem("IPAddress").Value)
                     End If
 
-                    ' Only an IP address not yet in Devices creates a device. A known device
-                    ' keeps its values, and the XML attributes are not applied to it.
+                    ' Only an IP address and port not yet in Devices create a device. A known
+                    ' device keeps its values, and the XML attributes are not applied to it.
                     If IsNothing(oDev) Then
                         oDev = New Device
                         oDev.Name = ""
@@ -164,6 +165,10 @@ Partial Public Class ConfigDialog
                                 SetContent(oDev, strContent(0)(iIndAtt), oAttri.Value)
                             End If
                         Next
+                        ' SupRate1, SupRate2, ... as SetXMLFile writes them.
+                        Do While Not IsNothing(objENode.Attributes.GetNamedItem("SupRate" & (oDev.SupportedRates.Count + 1)))
+                            oDev.SupportedRates.Add(objENode.Attributes.GetNamedItem("SupRate" & (oDev.SupportedRates.Count + 1)).Value)
+                        Loop
                         ' After the loop this holds the family of the last new device read.
                         strSelectedFamily = oDev.Family
                         'Alle Devices in der Liste 'Devices' abspeichern
@@ -344,9 +349,9 @@ Partial Public Class ConfigDialog
                         End If
                     End If
                     xtbAusgewSig(4, oCon2.Terminal).Value = oCon2.Active
-                    ' oDev is not looked up for this element. Columns 5, 7, 11 and 12 take
-                    ' whichever device the last preceding Device or AvailableChannel element
-                    ' assigned.
+                    ' Like an AvailableChannel, the row belongs to the device whose SerialNumber
+                    ' equals the channel's Devicename.
+                    oDev = Devices.Find(Function(oD) oD.SerialNumber = oCon2.Devicename)
                     If Not IsNothing(oDev) Then
                         xtbAusgewSig(5, oCon2.Terminal).Value = oDev.SerialNumber
                         xtbAusgewSig(7, oCon2.Terminal).Value = oDev.IPAddress

@@ -338,9 +338,9 @@ Partial Public Class ConfigDialog
                 ' Loop over all channels of device
                 For Each TConnector In TDevice.Connectors
                     _Connector = xmlDoc.CreateElement("AvailableChannel")
-                    ' Device name, index and terminal are written back into the connector objects
-                    ' themselves, not only into the XML.
-                    TConnector.Devicename = TDevice.Name
+                    ' Device serial number, index and terminal are written back into the connector
+                    ' objects themselves, not only into the XML.
+                    TConnector.Devicename = TDevice.SerialNumber
                     TConnector.Deviceindex = TDevice.DeviceIndex
                     TConnector.Terminal = j
                     j += 1

@@ -338,7 +338,7 @@ Partial Public Class ConfigDialog
         intStore = 0
         For loopX = 0 To xtbAusgewSig.SelectedCells.Count - 1
             If xtbAusgewSig.SelectedCells.Item(loopX).RowIndex > 0 Then
-                intA(intStore) = xtbAusgewSig.SelectedCells.Item(intStore).RowIndex
+                intA(intStore) = xtbAusgewSig.SelectedCells.Item(loopX).RowIndex
                 intStore = intStore + 1
             End If
         Next loopX

@@ -91,7 +91,7 @@ Partial Public Class FilterConfig
             cbxType.SelectedIndex = cbxIIRButterworthIndex
         ElseIf TypeOf OriginalFilter Is Seldavik.Api.Common.Entities.Filters.ButterworthFirFilter Then
             cbxType.SelectedIndex = cbxFIRButterworthIndex
-        Else
+        ElseIf TypeOf OriginalFilter Is Seldavik.Api.Common.Entities.Filters.NoFilter Then
             cbxType.SelectedIndex = cbxNofilterIndex
         End If
         If Not IsNothing(OriginalFilter) Then
@@ -139,10 +139,16 @@ Partial Public Class FilterConfig
 
     ''' <summary>
     ''' Applies the chosen filter to the device and hands it to the connector in the forms
-    ''' ConfigDialog reads. A problem of the device keeps the dialog open.
+    ''' ConfigDialog reads, the frequency in the current culture. A problem of the device keeps
+    ''' the dialog open. With no entry chosen (a filter type the list lacks, or typed text) Ok
+    ''' changes nothing, as Abbrechen.
     ''' </summary>
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
         Dim problems As List(Of Seldavik.Api.Common.Entities.Problems.Problem) = Nothing
+        If cbxType.SelectedIndex < 0 Then
+            btnAbbrechen_Click(sender, e)
+            Exit Sub
+        End If
         Dim signal As Seldavik.Api.Common.Entities.Signals.Signal = TempConnector.Channels(0).Signals(0)
         Dim filter As Seldavik.Api.Common.Entities.Filters.Filter = FilterOfType(cbxType.SelectedIndex)
         signal.AutoFilter = IsNothing(filter)
@@ -163,7 +169,7 @@ Partial Public Class FilterConfig
             TCConnector.Sensor.FilterFrequency = ""
         Else
             TCConnector.Sensor.FilterType = If(TypeOf filter Is Seldavik.Api.Common.Entities.Filters.NoFilter, "NoFilter", filter.GetType().Name.Replace("Filter", ""))
-            TCConnector.Sensor.FilterFrequency = If(TypeOf filter Is Seldavik.Api.Common.Entities.Filters.NoFilter, "", filter.CutOffFrequency.ToString("0.###", Globalization.CultureInfo.InvariantCulture))
+            TCConnector.Sensor.FilterFrequency = If(TypeOf filter Is Seldavik.Api.Common.Entities.Filters.NoFilter, "", filter.CutOffFrequency.ToString("0.###"))
         End If
         TCConnector.Sensor.UseAutofilter = IsNothing(filter)
         intReturn = 0

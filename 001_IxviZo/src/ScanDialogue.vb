@@ -114,16 +114,16 @@ Partial Public Class ScanDialogue
         Dim item As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         ' Items are told apart by their text. The three resource texts must differ, or the first
         ' match wins.
+        ' FillTable refills the grid and the tree from astrFoundDevices, whose columns are name,
+        ' serial number and IP address, so the device array itself is sorted.
         If item.Text = mItem1.Text Then
-            ' Tree node names are grid row indices. The tree must be rebuilt after every sort, or
-            ' node names would point at the wrong rows.
-            xtblFoundDevices.Sort(xtblFoundDevices.Columns(0), System.ComponentModel.ListSortDirection.Ascending)
+            QuickSortMultiDim(astrFoundDevices, 1, -1, -1)
             FillTable()
         ElseIf item.Text = mItem2.Text Then
-            xtblFoundDevices.Sort(xtblFoundDevices.Columns(2), System.ComponentModel.ListSortDirection.Ascending)
+            QuickSortMultiDim(astrFoundDevices, 2, -1, -1)
             FillTable()
         ElseIf item.Text = mItem3.Text Then
-            xtblFoundDevices.Sort(xtblFoundDevices.Columns(1), System.ComponentModel.ListSortDirection.Ascending)
+            QuickSortMultiDim(astrFoundDevices, 3, -1, -1)
             FillTable()
         End If
 

@@ -572,10 +572,11 @@ namespace MileTra
         private static readonly string[] FilterNames = { "NoFilter", "Bessel", "Butterworth", "ButterworthFir", "LinearPhase" };
 
         /// <summary>
-        /// One row per connector, and one empty row after them. Rows: 0 channel name, 1 unit ("-1":
-        /// no channel), 2 channel class, 3 filter class, 4 filter frequency, 5 connector JSON,
-        /// 6 connector index, 7 unit. CAN rows: 3 connector index, 4 connector JSON, then per
-        /// channel k from column 5+4k: name, index k, unit, channel JSON, ended by an empty cell.
+        /// One row per connector, and one empty row after them. Columns: 0 channel name, 1 unit
+        /// ("-1": no channel), 2 channel class, 3 filter class, 4 filter frequency in the current
+        /// culture, 5 connector JSON, 6 connector index, 7 unit. CAN rows: 3 connector index,
+        /// 4 connector JSON, then per channel k from column 5+4k: name, index k, unit, channel
+        /// JSON, ended by an empty cell.
         /// </summary>
         public void GetConnectors(int DeviceNo, out string[,] Connectors, out int NrOfConnectors, out double[] Rates, out int NrOfRates)
         {
@@ -625,7 +626,7 @@ namespace MileTra
                     Filter filter = channel.Signals[0].Filter;
                     Connectors[i, 1] = UnitOf(channel);
                     Connectors[i, 3] = filter != null ? filter.GetType().FullName : "";
-                    Connectors[i, 4] = filter != null ? ((double)filter.CutOffFrequency).ToString(CultureInfo.InvariantCulture) : "";
+                    Connectors[i, 4] = filter != null ? ((double)filter.CutOffFrequency).ToString(CultureInfo.CurrentCulture) : "";
                     Connectors[i, 5] = JsonConvert.SerializeObject(connector, settings);
                     Connectors[i, 6] = i.ToString();
                     Connectors[i, 7] = Connectors[i, 1];

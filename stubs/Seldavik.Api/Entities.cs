@@ -52,6 +52,11 @@ namespace Seldavik.Api.Common.Entities
                 {
                     Simulation.Store(this, index);
                 }
+                else
+                {
+                    // A refused connector keeps measuring as the device had it.
+                    SimulatedDevice.Link(this);
+                }
             }
             return !problems.HasError();
         }

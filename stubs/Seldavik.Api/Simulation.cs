@@ -166,7 +166,7 @@ namespace Seldavik.Api
             return value;
         }
 
-        private static void Link(Device device)
+        internal static void Link(Device device)
         {
             for (int c = 0; c < device.Connectors.Count; c++)
                 for (int ch = 0; ch < device.Connectors[c].Channels.Count; ch++)

@@ -74,7 +74,7 @@ Public Class ConfigDialogTests
     <Fact>
     Public Sub ScanGroupsQuantumXModulesAndRefusesANameAlreadyInTheTree()
         Dim scanTree As String() = Nothing
-        Dim devices As String() = Nothing
+        Dim devicesShown As String() = Nothing
         Dim driver As Driver = Scan(New Driver(), 0, "QX-Basis")
         driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
               .On("ScanDialogue", Sub(f)
@@ -87,13 +87,13 @@ Public Class ConfigDialogTests
               .Answer(DialogResult.OK) _
               .On("ScanDialogue", Sub(f) CType(f, ScanDialogue).btnAbbrechen.PerformClick()) _
               .On("ConfigDialog", Sub(f)
-                                      devices = Tree(f).Cast(Of TreeNode)().Select(Function(n) n.Name & "/" & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Name))).ToArray()
+                                      devicesShown = Devices(f)
                                       CType(f, ConfigDialog).btnAbbrechen.PerformClick()
                                   End Sub)
         Assert.Equal(-2, Show(driver))
         Assert.Equal(New String() {"QX-Basis (127.0.0.11, QX0001)/QX-Modul (QX0002)"}, scanTree)
         Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg23"), driver.Messages.Single())
-        Assert.Equal(New String() {"DQX-Basis/VKraft,VWeg,VTaster,CCAN-In", "DQX-Modul/VDehnung"}, devices)
+        Assert.Equal(New String() {"DQX-Basis/VKraft,VWeg,VTaster,CCAN-In", "DQX-Modul/VDehnung"}, devicesShown)
     End Sub
 
     <Fact>
@@ -139,15 +139,46 @@ Public Class ConfigDialogTests
         Assert.Equal(New String() {"Tor", "Temperatur Halle"}, xml.SelectNodes("/Measurement/MeasurementChannel").Cast(Of XmlElement)().Select(Function(e) e.GetAttribute("Name")))
         Assert.Equal("Bessel", CType(xml.SelectNodes("/Measurement/MeasurementChannel")(1), XmlElement).GetAttribute("FilterType"))
         Assert.Equal("1", CType(xml.SelectSingleNode("/Measurement/Device"), XmlElement).GetAttribute("SupRate1"))
+    End Sub
 
-        Dim devices As String() = Nothing
-        Assert.Equal(-2, Show(New Driver().On("ConfigDialog", Sub(f)
-                                                                 devices = Tree(f).Cast(Of TreeNode)().Select(Function(n) n.Name).ToArray()
-                                                                 rows = Table(f)
-                                                                 CType(f, ConfigDialog).btnAbbrechen.PerformClick()
-                                                             End Sub)))
-        Assert.Equal(New String() {"DPMX-Wand", "DPMX-Halle"}, devices)
-        Assert.Equal(New String() {"1:Tor", "2:Temperatur Halle"}, rows)
+    Private Shared Function Devices(ByVal f As Form) As String()
+        Return Tree(f).Cast(Of TreeNode)().Select(Function(n) n.Name & "/" & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Name))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ASavedQuantumXBaseAndModuleComeBackWithTheirChannelsAndSaveUnchanged()
+        Dim devicesShown As String() = Nothing
+        Dim filterShown As String = Nothing
+        Dim searched As Drawing.Color
+        Dim driver As Driver = Scan(New Driver(), 0, "QX-Basis")
+        driver.On("ConfigDialog", Sub(f)
+                                      MoveIn(f, "QX-Basis", "Kraft")
+                                      MoveIn(f, "QX-Modul", "Dehnung")
+                                      CType(f, ConfigDialog).btnOk.PerformClick()
+                                  End Sub)
+        Assert.Equal(0, Show(driver))
+        Dim saved As String = IO.File.ReadAllText(_xml)
+
+        driver = New Driver().On("ConfigDialog", Sub(f)
+                                                     devicesShown = Devices(f)
+                                                     ClickFilterCell(f, 1)
+                                                 End Sub) _
+                             .On("FilterConfig", Sub(f)
+                                                     filterShown = CType(f, FilterConfig).cbxType.Text
+                                                     CType(f, FilterConfig).btnAbbrechen.PerformClick()
+                                                 End Sub) _
+                             .On("ConfigDialog", Sub(f)
+                                                     Dim dialog As ConfigDialog = CType(f, ConfigDialog)
+                                                     dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 1)
+                                                     dialog.btnSearchChannel.PerformClick()
+                                                     searched = Tree(f)("DQX-Modul").Nodes("VDehnung").BackColor
+                                                     dialog.btnOk.PerformClick()
+                                                 End Sub)
+        Assert.Equal(0, Show(driver))
+        Assert.Equal(New String() {"DQX-Basis/VKraft,VWeg,VTaster,CCAN-In", "DQX-Modul/VDehnung"}, devicesShown)
+        Assert.Equal("IIR Bessel", filterShown)
+        Assert.Equal(Drawing.Color.Yellow, searched)
+        Assert.Equal(saved, IO.File.ReadAllText(_xml))
     End Sub
 
     Private Shared Sub ClickFilterCell(ByVal f As Form, ByVal row As Integer)
@@ -185,6 +216,13 @@ Public Class ConfigDialogTests
                                       MoveIn(f, "PMX-Wand", "Druck")
                                       nextCell(f)
                                   End Sub) _
+              .On("FilterConfig", Sub(f)
+                                      Dim dialog As FilterConfig = CType(f, FilterConfig)
+                                      shown.Add(dialog.cbxType.Text & "@" & dialog.cbxFilterFreq.Text)
+                                      dialog.cbxType.Text = "Tiefpass"
+                                      dialog.btnOk.PerformClick()
+                                  End Sub) _
+              .On("ConfigDialog", nextCell) _
               .On("FilterConfig", Choose(shown, "IIR Butterworth", "10", True)) _
               .On("ConfigDialog", nextCell) _
               .On("FilterConfig", Choose(shown, "IIR Bessel", "100", False)) _
@@ -197,13 +235,81 @@ Public Class ConfigDialogTests
                                       CType(f, ConfigDialog).btnOk.PerformClick()
                                   End Sub)
         Assert.Equal(0, Show(driver))
-        Assert.Equal(New String() {"LinearPhase@100Hz", "Butterworth@10Hz", "Butterworth@10Hz", "Autofilter", "Butterworth@100Hz"}, cells)
-        Assert.Equal(New String() {"Kein Filter@", "10,100", "IIR Butterworth@10", "10,100", "IIR Butterworth@10", "", "Autofilter@", "10,100"}, shown)
+        Assert.Equal(New String() {"LinearPhase@100Hz", "LinearPhase@100Hz", "Butterworth@10Hz", "Butterworth@10Hz", "Autofilter", "Butterworth@100Hz"}, cells)
+        Assert.Equal(New String() {"@", "@", "10,100", "IIR Butterworth@10", "10,100", "IIR Butterworth@10", "", "Autofilter@", "10,100"}, shown)
         Dim xml As New XmlDocument
         xml.Load(_xml)
         Dim channel As XmlElement = CType(xml.SelectSingleNode("/Measurement/MeasurementChannel"), XmlElement)
         Assert.Equal("Butterworth/100/False", channel.GetAttribute("FilterType") & "/" & channel.GetAttribute("FilterFrequency") & "/" & channel.GetAttribute("UseAutofilter"))
     End Sub
+    <Fact>
+    Public Sub FilterFrequenciesReachTheTableInTheCurrentCulture()
+        Dim cells As New List(Of String)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim driver As Driver = Scan(New Driver(), 1, "PMX-Halle")
+            driver.On("ConfigDialog", Sub(f)
+                                          MoveIn(f, "PMX-Halle", "Temperatur Halle")
+                                          cells.Add(FilterCell(f, 0))
+                                          ClickFilterCell(f, 0)
+                                      End Sub) _
+                  .On("FilterConfig", Choose(New List(Of String), "IIR Bessel", "0.5", True)) _
+                  .On("ConfigDialog", Sub(f)
+                                          cells.Add(FilterCell(f, 0))
+                                          CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                      End Sub)
+            Assert.Equal(-2, Show(driver))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal(New String() {"Bessel@.5Hz", "Bessel@.5Hz"}, cells)
+    End Sub
+
+    <Fact>
+    Public Sub SelectedRowsMoveDownAndUpTogether()
+        Dim moved As New List(Of String())
+        Dim driver As Driver = Scan(New Driver(), 0, "QX-Basis")
+        driver.On("ConfigDialog", Sub(f)
+                                      Dim dialog As ConfigDialog = CType(f, ConfigDialog)
+                                      For Each channel As String In {"Kraft", "Weg", "Taster"}
+                                          MoveIn(f, "QX-Basis", channel)
+                                      Next
+                                      MoveIn(f, "QX-Modul", "Dehnung")
+                                      dialog.xtbAusgewSig.ClearSelection()
+                                      dialog.xtbAusgewSig(1, 0).Selected = True
+                                      dialog.xtbAusgewSig(1, 2).Selected = True
+                                      dialog.btnAb.PerformClick()
+                                      moved.Add(Table(f))
+                                      dialog.btnAuf.PerformClick()
+                                      moved.Add(Table(f))
+                                      dialog.btnAbbrechen.PerformClick()
+                                  End Sub)
+        Assert.Equal(-2, Show(driver))
+        Assert.Equal(New String() {"1:Weg", "2:Kraft", "3:Dehnung", "4:Taster"}, moved(0))
+        Assert.Equal(New String() {"1:Kraft", "2:Weg", "3:Taster", "4:Dehnung"}, moved(1))
+    End Sub
+
+    <Fact>
+    Public Sub ScanListSortsByTheColumnItsMenuItemNames()
+        Dim orders As New List(Of String)
+        Dim driver As New Driver
+        driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
+              .On("ScanDialogue", Sub(f)
+                                      Dim dialog As ScanDialogue = CType(f, ScanDialogue)
+                                      dialog.cbxFamily.SelectedIndex = 1
+                                      For Each column As String In {"IP-Adresse", "Seriennummer"}
+                                          CType(Driver.Field(f, "objContextMenuScan"), ContextMenuStrip).Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text.Contains(column)).PerformClick()
+                                          orders.Add(String.Join(",", dialog.xtblFoundDevices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value)) & "/" &
+                                                     String.Join(",", dialog.MultiSelectTreeView1.Nodes("R").Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text.Split(" "c)(0))))
+                                      Next
+                                      dialog.btnAbbrechen.PerformClick()
+                                  End Sub) _
+              .On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAbbrechen.PerformClick())
+        Assert.Equal(-2, Show(driver))
+        Assert.Equal(New String() {"PMX-Wand,PMX-Halle/PMX-Wand,PMX-Halle", "PMX-Halle,PMX-Wand/PMX-Halle,PMX-Wand"}, orders)
+    End Sub
+
     Private Shared Sub ContextMenu(ByVal f As Form, ByVal device As String, ByVal item As String)
         Dim dialog As ConfigDialog = CType(f, ConfigDialog)
         dialog.treeVerfSig.SelectedNode = dialog.treeVerfSig.Nodes("R").Nodes("D" & device)

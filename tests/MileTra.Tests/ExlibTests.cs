@@ -120,6 +120,8 @@ namespace MileTra.Tests
                 Assert.Equal(0, _api.SetConnector(original[2, 5].Replace("\"Sollwert\"", "\"Sollwert2\""), 1, 2));
                 Assert.Equal(0, _api.SetChannel(original[5, 12].Replace("\"Oeltemperatur\"", "\"Oel\""), 1, 5, 1));
                 Assert.Equal(0, _api.SetConnector("{ no json", 1, 3));
+                Assert.Equal(-1, _api.SetConnector(original[0, 5].Replace("\"CutOffFrequency\":10.0", "\"CutOffFrequency\":55.0"), 1, 0));
+                Assert.InRange(Single(0), -1.5, 2.5);
 
                 _api.DisConnectDevice(1);
                 Connect("quantumx", "127.0.0.11");
