@@ -51,6 +51,13 @@ Namespace Tools
         End Sub
 
         Protected Overrides Sub OnBeforeSelect(ByVal e As TreeViewCancelEventArgs)
+            ' Mono moves the selection on when the selected node is removed, even to a node removed
+            ' with it, as in Nodes.Clear(); Windows raises no selection then.
+            Dim top As TreeNode = e.Node
+            Do While top IsNot Nothing AndAlso top.Parent IsNot Nothing
+                top = top.Parent
+            Loop
+            If top IsNot Nothing AndAlso Not Nodes.Contains(top) Then e.Cancel = True
             MyBase.OnBeforeSelect(e)
             If Not e.Cancel AndAlso e.Node IsNot Nothing Then ChangeSelection(e.Node)
         End Sub

@@ -298,6 +298,8 @@ Public Class ConfigDialogTests
               .On("ScanDialogue", Sub(f)
                                       Dim dialog As ScanDialogue = CType(f, ScanDialogue)
                                       dialog.cbxFamily.SelectedIndex = 1
+                                      ' A right click on the root selects it under Mono.
+                                      dialog.MultiSelectTreeView1.SelectedNode = dialog.MultiSelectTreeView1.Nodes("R")
                                       For Each column As String In {"IP-Adresse", "Seriennummer"}
                                           CType(Driver.Field(f, "objContextMenuScan"), ContextMenuStrip).Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text.Contains(column)).PerformClick()
                                           orders.Add(String.Join(",", dialog.xtblFoundDevices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value)) & "/" &
