@@ -37,10 +37,10 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
             Workbook excelWorkbook = null;
             Range rangeData = null;
             var connectionstringPostgres = language;
+            var dt = new ProgressImportForm();
             try
             {
                 Worksheet worksheet = null;
-                var dt = new ProgressImportForm();
                 excelWorkbook = excelApp.Workbooks.Open(filename, Type.Missing, Type.Missing,
                                                         Type.Missing, Type.Missing, Type.Missing, Type.Missing,
                                                         Type.Missing, Type.Missing, Type.Missing, Type.Missing,
@@ -82,12 +82,13 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
             }
             catch (Exception)
             {
-                // An empty cell in column 5 makes ToString throw, so any failure returns only the
-                // commands gathered before that row.
-                return sqlString.ToString();
+                // An empty cell in column 5 makes ToString throw. Any failure reaches the caller,
+                // so no part of the commands is applied.
+                throw;
             }
             finally
             {
+                dt.Dispose();
                 //Close the Workbook
                 if (excelWorkbook != null)
                 {
@@ -199,8 +200,8 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                 }
                 catch (Exception)
                 {
-                    // On any failure the statements built so far are returned.
-                    return sqlString.ToString();
+                    // Any failure reaches the caller, so no part of the statements is applied.
+                    throw;
                 }
                 finally
                 {

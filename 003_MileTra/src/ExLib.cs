@@ -250,7 +250,7 @@ namespace MileTra
             catch (Exception ex)
             {
                 Trace.WriteLine(string.Format("{0} - {1}", ex.Message, ex));
-
+                return -1;
             }
 
             blnPrepared = false;
@@ -299,7 +299,7 @@ namespace MileTra
             catch (Exception ex)
             {
                 Trace.WriteLine(string.Format("{0} - {1}", ex.Message, ex));
-
+                return -1;
             }
 
             return 0;
@@ -341,7 +341,7 @@ namespace MileTra
             catch (Exception ex)
             {
                 Trace.WriteLine(string.Format("{0} - {1}", ex.Message, ex));
-
+                return -1;
             }
 
             return 0;
@@ -370,7 +370,7 @@ namespace MileTra
                 catch (Exception ex)
                 {
                     Trace.WriteLine(string.Format("{0} - {1}", ex.Message, ex));
-
+                    return -1;
                 }
                 _deviceList = _deviceList.OrderBy(n => n.Name).ToList();
             }
@@ -422,7 +422,9 @@ namespace MileTra
                 catch (Exception ex)
                 {
                     Trace.WriteLine(string.Format("{0} - {1}", ex.Message, ex));
-
+                    Devices = new string[0, 8];
+                    NrOfDevices = 0;
+                    return -1;
                 }
                 _deviceList = _deviceList.OrderBy(n => n.Name).ToList();
             }
@@ -530,6 +532,8 @@ namespace MileTra
                     if (problems.HasError())
                     {
                         Trace.WriteLine("AssignChannel terminated (due to error).");
+                        ErrorInfo = problems[0].Message;
+                        return;
                     }
                 }
                 Devices[DeviceNo].WriteTeds(Connector, out problems, sensor, null, null);
@@ -543,6 +547,7 @@ namespace MileTra
                     if (problems.HasError())
                     {
                         Trace.WriteLine("AssignChannel terminated (due to error).");
+                        ErrorInfo = problems[0].Message;
                         return;
                     }
                 }
@@ -1207,7 +1212,7 @@ namespace MileTra
 
             if (blnLastUsed)
             {
-                FillMeasurementBuffer();
+                ErrorCode = FillMeasurementBuffer();
                 for (int i = 0; i < NumberOfTasks; i++)
                 {
                     if (MeasurementStopped[i])
@@ -1358,7 +1363,7 @@ namespace MileTra
             }
             SignalBuffer = null;
             GC.Collect();
-            NumberOfTasks--;
+            NumberOfTasks = Math.Max(0, NumberOfTasks - 1);
             DataCollected[MeasurementIndex] = true;        //no need for Buffer refresh
             MeasurementStopped[MeasurementIndex] = true;
 

@@ -120,6 +120,9 @@ namespace CommandLineClient.Tests
         [Fact]
         public void SqlCommandsOfTheFifthColumnAreApplied()
         {
+            // Sheet "Luecke": a command, a row with no command, a command
+            Assert.Throws<NullReferenceException>(() => RunMain(_workbook, "Luecke", "sql"));
+            Assert.Equal("x|y|eins|zwei|drei", Translations());
             RunMain(_workbook, "Sql", "sql");
             Assert.Equal("Erster|Zweiter|eins|zwei|drei", Translations());
         }

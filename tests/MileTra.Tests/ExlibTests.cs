@@ -77,6 +77,10 @@ namespace MileTra.Tests
             Assert.Equal(2, nrOfDevices);
             Assert.Equal(new[] { "QX0002", "127.0.0.11", "QuantumX", "5002", "4.28", "1.2", "MX1615B" }, Enumerable.Range(1, 7).Select(c => devices[1, c].Trim()));
             Assert.Equal(0, _api.ScanTest());
+
+            // A scan that throws (here: no Init before it) reports failure and no devices.
+            Assert.Equal(-1, new Exlib().Scan("all", out devices, out nrOfDevices));
+            Assert.Equal(0, nrOfDevices);
         }
 
         [Fact]
@@ -119,7 +123,8 @@ namespace MileTra.Tests
             {
                 Assert.Equal(0, _api.SetConnector(original[2, 5].Replace("\"Sollwert\"", "\"Sollwert2\""), 1, 2));
                 Assert.Equal(0, _api.SetChannel(original[5, 12].Replace("\"Oeltemperatur\"", "\"Oel\""), 1, 5, 1));
-                Assert.Equal(0, _api.SetConnector("{ no json", 1, 3));
+                Assert.Equal(-1, _api.SetConnector("{ no json", 1, 3));
+                Assert.Equal(-1, _api.SetChannel("{ no json", 1, 5, 0));
                 Assert.Equal(-1, _api.SetConnector(original[0, 5].Replace("\"CutOffFrequency\":10.0", "\"CutOffFrequency\":55.0"), 1, 0));
                 Assert.InRange(Single(0), -1.5, 2.5);
 
@@ -217,6 +222,9 @@ namespace MileTra.Tests
             Assert.Equal("Error Sensor 'Kraft 1 MN' not found in Database", error);
             _api.SetChanSensor(1, 0, "Kraft 50 kN", database + ".missing", out error);
             Assert.StartsWith("Error opening Database", error);
+            _api.DisConnectDevice(1);
+            _api.SetChanSensor(1, 0, "Kraft 50 kN", database, out error);
+            Assert.Equal("Device QX-Modul is not connected", error);
             SqliteConnection.ClearAllPools();
             File.Delete(database);
         }
