@@ -3,8 +3,8 @@ Imports System.Globalization
 
 ''' <summary>
 ''' Dialog that assigns a sensor from the sensor database to one channel. The caller gets 0 after
-''' Ok, -2 after Abbrechen, and -1 if the device could not be reached, in which case the dialog is
-''' never shown.
+''' Ok, -2 after Abbrechen or the close box, and -1 if the device could not be reached, in which
+''' case the dialog is never shown.
 ''' </summary>
 Public Class ChannelConfig
 
@@ -56,12 +56,13 @@ Public Class ChannelConfig
         'Sensordatabase anzeigen
         Call ConnectDBTree()
 
-        MyCursor = Cursors.Default
+        Cursor = Cursors.Default
 
+        ' 1 until btnOk (0) or btnAbbrechen (-2) sets it; closing the window any other way runs
+        ' btnAbbrechen.
+        intReturn = 1
         Me.ShowDialog()
 
-        ' Set by btnOk (0) or btnAbbrechen (-2). Closing the window any other way leaves it
-        ' unchanged.
         Return intReturn
 
     End Function
@@ -72,7 +73,7 @@ Public Class ChannelConfig
     ''' </summary>
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
 
-        MyCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
         Application.DoEvents()
         '
         API.Init(1.0E+07)
@@ -132,6 +133,16 @@ Public Class ChannelConfig
         For intI = 0 To Controls.Count - 1
             TexteAktual(Controls(intI), "ToolTipText")
         Next
+
+    End Sub
+
+    Private Sub ChannelConfig_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+
+        ' The close box acts as Abbrechen, so an assigned sensor is put back.
+        If intReturn = 1 Then
+            e.Cancel = True
+            BeginInvoke(New MethodInvoker(AddressOf btnAbbrechen.PerformClick))
+        End If
 
     End Sub
 
@@ -255,14 +266,14 @@ Public Class ChannelConfig
 
             Dim channel As Seldavik.Api.Common.Entities.Channels.AnalogInChannel
             ' Only the first channel of the connector is used. TryCast gives Nothing when that
-            ' channel is not an analog input.
+            ' channel is not an analog input, and then no sensor is shown.
             channel = TryCast(mydevice.Connectors(TCConnector.Connectorindex).Channels(0), Seldavik.Api.Common.Entities.Channels.AnalogInChannel)
 
 
-            SensorPg2.SelectedObject = channel.Sensor
+            SensorPg2.SelectedObject = channel?.Sensor
             ' Kept so btnAbbrechen_Click can reassign this sensor if the user cancels after a
             ' change.
-            Me.sensorOriginal = channel.Sensor
+            Me.sensorOriginal = channel?.Sensor
             SensorPg2.Refresh()
         Else
             txtError.Visible = True
@@ -278,14 +289,14 @@ Public Class ChannelConfig
     End Function
 
     ''' <summary>
-    ''' Writes the selected sensor to the device right away, not on Ok. It sets blnIsChanged even
-    ''' when nothing was selected or the assignment failed, so Abbrechen then writes the original
-    ''' sensor back.
+    ''' Writes the selected sensor to the device right away, not on Ok. Once the device is reached,
+    ''' it sets blnIsChanged even when nothing was selected or the assignment failed, so Abbrechen
+    ''' then writes the original sensor back.
     ''' </summary>
     Private Sub btnInListe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInListe.Click
 
 
-        MyCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
         Application.DoEvents()
         Dim problems As List(Of Seldavik.Api.Common.Entities.Problems.Problem)
 
@@ -322,6 +333,9 @@ Public Class ChannelConfig
                 If wDebugLevel > 3 Then OutputDebugString(String.Format("Lib: Problem: {0}", problem.Message))
                 txtError.Text = txtError.Text & problem.Message
             Next
+            txtError.Visible = True
+            Cursor = Cursors.Default
+            Exit Sub
         End If
         connected = True
 
@@ -356,12 +370,14 @@ Public Class ChannelConfig
             End If
         Catch ex As Exception
             If wDebugLevel > 3 Then OutputDebugString(ex.Message & ", " & ex.ToString)
+            txtError.Text = ex.Message
+            txtError.Visible = True
         End Try
 
         ' Runs after the Try block, so the device is disconnected even when the assignment threw.
         daqEnvironment.Disconnect(mydevice)
         mydevice = Nothing
-        MyCursor = Cursors.Default
+        Cursor = Cursors.Default
 
         blnIsChanged = True
 
@@ -377,7 +393,7 @@ Public Class ChannelConfig
         If blnIsChanged Then
 
 
-            MyCursor = Cursors.WaitCursor
+            Cursor = Cursors.WaitCursor
             Application.DoEvents()
 
             'Device korrekt zuordnen
@@ -439,7 +455,7 @@ Public Class ChannelConfig
 
             daqEnvironment.Disconnect(mydevice)
             mydevice = Nothing
-            MyCursor = Cursors.Default
+            Cursor = Cursors.Default
 
         End If
 

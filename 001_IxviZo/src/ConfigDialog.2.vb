@@ -154,7 +154,7 @@ Partial Public Class ConfigDialog
 
     If mItem.Text = mItem2.Text Then
       If MsgBox(Replace(MeldungAktual("Msg3"), "{}", Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1)), vbQuestion + vbYesNo, "") = vbYes Then
-        MyCursor = System.Windows.Forms.Cursors.WaitCursor
+        Cursor = System.Windows.Forms.Cursors.WaitCursor
         ' Lets the wait cursor appear before the removal work starts.
         System.Windows.Forms.Application.DoEvents()
         RemoveDevice(treeVerfSig.SelectedNode)
@@ -164,7 +164,7 @@ Partial Public Class ConfigDialog
         treeVerfSig.SelectedNode.ForeColor = Color.Red
         treeVerfSig.SelectedNode.NodeFont = New Font(treeVerfSig.Font, FontStyle.Bold + FontStyle.Italic)
         treeVerfSig.SelectedNode.Text = Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, treeVerfSig.SelectedNode.Name.Length - 1)
-        MyCursor = System.Windows.Forms.Cursors.Default
+        Cursor = System.Windows.Forms.Cursors.Default
         blnDeviceDeleted = True
       End If
       Exit Sub
@@ -183,6 +183,10 @@ Partial Public Class ConfigDialog
         ' InputBox returns "" on Cancel, so an empty entry leaves the address unchanged.
         If strNewIP <> "" Then
           aDevice.IPAddress = strNewIP
+          ' The device's rows in the table (column 7 IP address, column 11 port) follow it.
+          For intIndex As Integer = 0 To xtbAusgewSig.RowCount - 1
+            If xtbAusgewSig(7, intIndex).Value = strOldIP And xtbAusgewSig(11, intIndex).Value = aDevice.Port Then xtbAusgewSig(7, intIndex).Value = strNewIP
+          Next
           ' Only the displayed text shows the new IP; the node Name keeps its original value.
           treeVerfSig.SelectedNode.Text = Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1) & " (IP: " & strNewIP & ")"
         End If

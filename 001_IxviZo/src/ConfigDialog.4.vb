@@ -474,7 +474,7 @@ Partial Public Class ConfigDialog
         Dim strQuest As String
 
         API.Init(10000000)
-        MyCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
 
         ' i is never assigned, so every connect, connector read and disconnect in this function
         ' uses device slot 0.
@@ -509,7 +509,12 @@ Partial Public Class ConfigDialog
             Else
                 intRet = API.ConnectDevice(TDevice.IPAddress, TDevice.Family, i, TDevice.Port)
             End If
-            ' Connectors are read and the device is disconnected right away, whatever intRet was.
+            ' A device that can't be reached is not added.
+            If intRet <> 0 Then
+                MsgBox(Replace(MeldungAktual("Msg5"), "{}", TDevice.Name + "(" & TDevice.IPAddress + ")"), MsgBoxStyle.Information)
+                Return intRet
+            End If
+            ' Connectors are read and the device is disconnected right away.
             TDevice.GetConnectors(API, i, isInput)
             API.DisConnectDevice(i)
             ' The index starts at Count + 1 and counts up while the lookup still finds a device.
@@ -573,8 +578,8 @@ Partial Public Class ConfigDialog
             End If
         End If
 
-        ' TRet is only set in the reconnect branch. For a new device it keeps its default 0, so
-        ' the scan, tree refresh and channel check below run whatever ConnectDevice returned.
+        ' TRet is only set in the reconnect branch. For a new device that was reached it keeps its
+        ' default 0, so the scan, tree refresh and channel check below run.
         If TRet = 0 Then
 
             ' Scan of available signals
@@ -622,13 +627,13 @@ Partial Public Class ConfigDialog
         ' intReturn is also the dialog's own result field. It is overwritten here until OK (0) or
         ' cancel (-2) sets it again.
         intReturn = DeviceConfig.ShowDeviceConfigDialog(TDevice, Devices, isInput, True, strSelectedFamily, wDebugLevel, False)
-        MyCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
         If intReturn = 0 Then
             HandleDevices(TDevice, Devices, False)
         End If
         ' Restores the colour that btnAddDevice_Enter set to gray.
         btnAddDevice.BackColor = System.Drawing.SystemColors.Control
-        MyCursor = Cursors.Default
+        Cursor = Cursors.Default
     End Sub
 
     Private Sub btnAddDevice_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddDevice.Enter

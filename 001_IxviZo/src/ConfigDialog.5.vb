@@ -336,12 +336,14 @@ Partial Public Class ConfigDialog
         Dim intZ As Integer
         ReDim intA(xtbAusgewSig.SelectedCells.Count - 1)
         intStore = 0
+        ' Each selected row once, however many of its cells are selected
         For loopX = 0 To xtbAusgewSig.SelectedCells.Count - 1
-            If xtbAusgewSig.SelectedCells.Item(loopX).RowIndex > 0 Then
+            If Array.IndexOf(intA, xtbAusgewSig.SelectedCells.Item(loopX).RowIndex, 0, intStore) < 0 Then
                 intA(intStore) = xtbAusgewSig.SelectedCells.Item(loopX).RowIndex
                 intStore = intStore + 1
             End If
         Next loopX
+        ReDim Preserve intA(intStore - 1)
         Array.Sort(intA)
         ' Moving down starts with the lowest row on screen, and moving up with the highest. This
         ' way a moved row never lands on a selected row that has not been handled yet.

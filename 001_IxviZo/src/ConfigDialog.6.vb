@@ -42,7 +42,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         Dim objChannelConfig As New ChannelConfig
         Dim TempDeviceList As New List(Of Device)
         Dim blnAnyError As String = ""
-        MyCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
         TempDeviceList.Clear()
         ' Iterates a snapshot because Devices is handed to the calls below. Changing a List while
         ' it is enumerated with For Each throws.
@@ -66,7 +66,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
             Else
             End If
         Next
-        MyCursor = Cursors.Default
+        Cursor = Cursors.Default
         If blnAnyError <> "" Then
             MsgBox(MeldungAktual("Msg10") & vbCrLf & blnAnyError, MsgBoxStyle.Information, "")
         End If
@@ -77,11 +77,11 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         Dim tempNode As TreeNode = treeVerfSig.SelectedNode
         If treeVerfSig.SelectedNode.Name = "R" Then     'refresh devices
             If MsgBox(MeldungAktual("Msg11"), MsgBoxStyle.YesNo + MsgBoxStyle.Question, "") = vbYes Then
-                MyCursor = Cursors.WaitCursor
+                Cursor = Cursors.WaitCursor
                 RefreshDevices()
                 ' Restores the selection that was current before the refresh.
                 treeVerfSig.SelectedNode = tempNode
-                MyCursor = Cursors.Default
+                Cursor = Cursors.Default
             End If
         ElseIf treeVerfSig.SelectedNode.ForeColor = Color.Red Then
             MsgBox(MeldungAktual("Msg12"), , "")
@@ -95,25 +95,25 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
             Dim strDeviceName As String
             If Strings.Left(treeVerfSig.SelectedNode.Name, 1) = "V" Then Exit Sub
             If Strings.Left(treeVerfSig.SelectedNode.Name, 1) = "D" Then
-                MyCursor = Cursors.WaitCursor
+                Cursor = Cursors.WaitCursor
                 Application.DoEvents()
                 ' Node names carry a one-letter tag in front of the device or channel name.
                 ' Right(Name, Length - 1) removes it, so "DRack1" is looked up as "Rack1". Deleted
                 ' devices are not matched.
                 TempDevice = Devices.Find(Function(t) (t.Name = Strings.Right(treeVerfSig.SelectedNode.Name, treeVerfSig.SelectedNode.Name.Length - 1) AndAlso t.blnIsDeleted = False))
                 If IsNothing(TempDevice) Then
-                    MyCursor = Cursors.Default
+                    Cursor = Cursors.Default
                     Exit Sub 'Device ist global, kann nicht editiert werden
                 End If
                 strDeviceName = TempDevice.Name
-                MyCursor = Cursors.Default
+                Cursor = Cursors.Default
                 intReturn = objDeviceConfig.ShowDeviceConfigDialog(TempDevice, Devices, isInput, False, strSelectedFamily, wDebugLevel, True)
                 If intReturn = 0 Then
                     HandleDevices(TempDevice, Devices, False)
                 Else
                 End If
                 treeVerfSig.SelectedNode = tempNode
-                MyCursor = Cursors.Default
+                Cursor = Cursors.Default
             End If
         End If
         Exit Sub
@@ -200,7 +200,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
             Exit Sub
         End If
         Dim objScanDialog As New ScanDialogue
-        MyCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
         Application.DoEvents()
         Dim intDeviceCounter As Integer = 0
         Dim intDeviceIndex As Object
@@ -226,7 +226,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         Next
         If intDeviceCounter > 0 Then
             objScanDialog.ShowScanDialogue(element, intDeviceCounter, strSelectedFamily, wDebugLevel, Devices)
-            myCursor = Cursors.WaitCursor
+            Cursor = Cursors.WaitCursor
             If wDebugLevel > 3 Then
                 OutputDebugString("Client: Lib: Found " & intDeviceCounter & " Devices")
             End If
@@ -257,8 +257,9 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                         'Check with serial, and then the IP Address of devices if already present
                         If Not 0 = API.ConnectDevice(TempDevice.IPAddress, TempDevice.Family, intDeviceIndex, TempDevice.Port) Then
                             MsgBox(Replace(MeldungAktual("Msg24"), "{}", TempDevice.IPAddress), MsgBoxStyle.Information)
-                            myCursor = Cursors.Default
-                            Exit Sub
+                            Cursor = Cursors.Default
+                            ' The devices added so far are still shown, and the library reset.
+                            Exit For
                         End If
                         TempDevice.GetConnectors(API, intDeviceIndex, isInput)
                         API.DisConnectDevice(intDeviceIndex)
@@ -287,7 +288,12 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                                 ' device takes the same place and index as before.
                                 Dim tempint As Integer = Devices.IndexOf(TempDevice1)
                                 Devices.Remove(TempDevice1)
-                                API.ConnectDevice(TempDevice.IPAddress, TempDevice.Family, intDeviceIndex, TempDevice.Port)
+                                If Not 0 = API.ConnectDevice(TempDevice.IPAddress, TempDevice.Family, intDeviceIndex, TempDevice.Port) Then
+                                    ' The device keeps what was read before.
+                                    Devices.Insert(tempint, TempDevice1)
+                                    MsgBox(Replace(MeldungAktual("Msg24"), "{}", TempDevice.IPAddress), MsgBoxStyle.Information)
+                                    Exit For
+                                End If
                                 TempDevice.GetConnectors(API, intDeviceIndex, isInput)
                                 API.DisConnectDevice(intDeviceIndex)
                                 TempDevice.DeviceIndex = TempDevice1.DeviceIndex
@@ -338,7 +344,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                 OutputDebugString("Lib: ReScan3: " & TempDevice3.Name & ", DeviceIndex: " & TempDevice3.DeviceIndex)
             End If
         Next
-        MyCursor = Cursors.Default
+        Cursor = Cursors.Default
         CheckChannelList()
     End Sub
 
@@ -352,7 +358,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         ' The node name without its leading tag replaces "{}" in the confirmation text.
         Dim answer = MsgBox(Replace(MeldungAktual("Msg16"), "{}", Strings.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1)), vbQuestion + vbYesNo, "")
         If answer = vbYes Then
-            myCursor = Cursors.WaitCursor
+            Cursor = Cursors.WaitCursor
             Application.DoEvents()
             RemoveDevice(treeVerfSig.SelectedNode)
             DeleteDevice(treeVerfSig.SelectedNode)
@@ -362,7 +368,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
             treeVerfSig.SelectedNode.NodeFont = New System.Drawing.Font(treeVerfSig.Font, FontStyle.Bold + FontStyle.Italic)
             treeVerfSig.SelectedNode.Text = Strings.Right(treeVerfSig.SelectedNode.Name, treeVerfSig.SelectedNode.Name.Length - 1)
             blnDeviceDeleted = True
-            myCursor = Cursors.Default
+            Cursor = Cursors.Default
         End If
     End Sub
 
@@ -385,6 +391,8 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         Dim tempDevice1 = Devices.Find(Function(t) t.SerialNumber = xtbAusgewSig.Item(5, intIndex).Value)
         If Not IsNothing(tempDevice1) Then
             Dim TempConnector = tempDevice1.Connectors.Find(Function(t) t.Channelname = xtbAusgewSig.Item(1, intIndex).Value)
+            ' A channel the device no longer has is not in the tree.
+            If IsNothing(TempConnector) Then Exit Sub
             If wDebugLevel > 3 Then
                 OutputDebugString("Device: " & tempDevice1.Name & ", Variable" & TempConnector.Channelname)
             End If
@@ -408,7 +416,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
 
     Private Sub xtbAusgewSig_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles xtbAusgewSig.CellClick
         Dim objFilterConfig As New FilterConfig
-        myCursor = Cursors.WaitCursor
+        Cursor = Cursors.WaitCursor
         Application.DoEvents()
         ' Reacts only to column 3, ignores the header row (RowIndex -1), and ignores disabled
         ' filter buttons.
@@ -444,7 +452,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                 End If
             End If
         End If
-        myCursor = Cursors.Default
+        Cursor = Cursors.Default
     End Sub
 
 End Class

@@ -107,12 +107,12 @@ Partial Public Class ConfigDialog
     'OUTPUT DEBUG
     Private Declare Sub OutputDebugString Lib "kernel32" Alias "OutputDebugStringA" (ByVal lpOutputString As String)
     'HTMLHELP
-    Private Declare Function HtmlHelp Lib "hhctrl.ocx" Alias "HtmlHelpA" (ByVal hwndCaller As Long, ByVal pszFile As String, ByVal uCommand As Long, ByVal dwData As Long) As Long
+    Private Declare Function HtmlHelp Lib "hhctrl.ocx" Alias "HtmlHelpA" (ByVal hwndCaller As IntPtr, ByVal pszFile As String, ByVal uCommand As Integer, ByVal dwData As IntPtr) As IntPtr
     ''' <summary>
     ''' The same HtmlHelpA export is declared a second time with a String last parameter, so a topic
     ''' name can be passed where HtmlHelp takes a number.
     ''' </summary>
-    Private Declare Function HtmlHelpTopic Lib "hhctrl.ocx" Alias "HtmlHelpA" (ByVal hWnd As Long, ByVal lpHelpFile As String, ByVal wCommand As Long, ByVal dwData As String) As Long
+    Private Declare Function HtmlHelpTopic Lib "hhctrl.ocx" Alias "HtmlHelpA" (ByVal hWnd As IntPtr, ByVal lpHelpFile As String, ByVal wCommand As Integer, ByVal dwData As String) As IntPtr
     ''' <summary>
     ''' The HTML Help command that opens a single topic, meant as the command argument to
     ''' HtmlHelpTopic.

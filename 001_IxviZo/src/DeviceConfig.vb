@@ -155,7 +155,7 @@ Public Class DeviceConfig
         ' Set before connecting so that closing without a serial number reports -1.
         intReturn = -1
 
-        MyCursor = System.Windows.Forms.Cursors.WaitCursor
+        Cursor = System.Windows.Forms.Cursors.WaitCursor
 
         ' A connection made with the Connect button is reused, so OK does not read the device a
         ' second time.
@@ -169,7 +169,7 @@ Public Class DeviceConfig
 
             ' A clashing name keeps the dialog open with intReturn still -1.
             If dictSDeviceNames.ContainsKey(TInternDevice.Name) Then
-                MyCursor = System.Windows.Forms.Cursors.Default
+                Cursor = System.Windows.Forms.Cursors.Default
                 MsgBox(MeldungAktual("Msg23"), MsgBoxStyle.Exclamation)
 
                 Exit Sub
@@ -290,7 +290,7 @@ Public Class DeviceConfig
         TInternDevice = New Device
         TInternDevice.SerialNumber = ""
 
-        MyCursor = System.Windows.Forms.Cursors.WaitCursor
+        Cursor = System.Windows.Forms.Cursors.WaitCursor
         Application.DoEvents()
 
         IPAddress = ebxIPAddress.Text
@@ -338,7 +338,7 @@ Public Class DeviceConfig
         Else
             For Each seldavikProblemsTemp In seldavikProblems
                 ' This problem still counts as a read and copies the data, but the port is not
-                ' copied. blnDeviceConnected stays False, so OK connects again.
+                ' copied. The serial number it copies marks the device as connected below.
                 If seldavikProblemsTemp.Message = "Communication failed during setting or getting the ConnectionInfo of the device." Then
                     Trace.WriteLine(String.Format("Lib: Device {0} is connected.", seldavikDevice.Name))
 
@@ -374,10 +374,10 @@ Public Class DeviceConfig
                 End If
 
             Next
-            blnDeviceConnected = False
+            blnDeviceConnected = (TInternDevice.SerialNumber <> "")
         End If
 
-        MyCursor = System.Windows.Forms.Cursors.Default
+        Cursor = System.Windows.Forms.Cursors.Default
 
     End Sub
 

@@ -70,7 +70,10 @@ Partial Public Class ScanDialogue
 
         CreateKontextMenu()
 
+        ' Only Add sets 0; closing the window any other way counts as Abbrechen.
+        intReturn = -2
         ShowDialog()
+        If intReturn <> 0 Then Me.intNumberOfDevices = -1
         NrOfDevices = Me.intNumberOfDevices
         ' The device array and the family are handed back only after Add. After Cancel, the
         ' caller's values stay unchanged.
@@ -255,31 +258,38 @@ Partial Public Class ScanDialogue
         If Not IsNothing(MultiSelectTreeView1.SelectedNode) Then
             MultiSelectTreeView1.SelectNode(MultiSelectTreeView1.SelectedNode)
         End If
+        ' The root is no device.
+        MultiSelectTreeView1.DeselectNode(MultiSelectTreeView1.Nodes("R"))
         Dim NumberOfSelectedNodes As Integer = CInt(MultiSelectTreeView1.SelectedNodes.Count)
+        ' Kept for a clash, which leaves the scanned devices in the dialog.
+        Dim astrScannedDevices(,) As String = astrFoundDevices
+        Dim intScannedDevices As Integer = intNumberOfDevices
         intNumberOfDevices = NumberOfSelectedNodes
         OutputDebugString("intNumberOfDevices: " & CStr(intNumberOfDevices))
         ' One row per selected node, with eight columns. With no selection the array is empty and
         ' the dialog still closes with 0.
         ReDim astrFoundDevices(intNumberOfDevices - 1, 7)
 
-        Me.MyCursor = (System.Windows.Forms.Cursors.WaitCursor)
+        Me.Cursor = (System.Windows.Forms.Cursors.WaitCursor)
 
         For row = 0 To intNumberOfDevices - 1
             Z = CInt(MultiSelectTreeView1.SelectedNodes.Item(row).Name)
             astrFoundDevices(row, 0) = CStr(xtblFoundDevices.Rows(Z).Cells(0).Value)
             ' A name clashes if it is already in this selection or already known to the caller.
-            ' The dialog then stays open with intReturn unchanged. dictDeviceNames is cleared so
-            ' that a retry starts fresh.
+            ' The dialog then stays open with intReturn unchanged and the scanned devices back.
+            ' dictDeviceNames is cleared so that a retry starts fresh.
             If dictDeviceNames.ContainsKey(astrFoundDevices(row, 0)) Then
-                intNumberOfDevices = 0
-                Me.MyCursor = (System.Windows.Forms.Cursors.Default)
+                astrFoundDevices = astrScannedDevices
+                intNumberOfDevices = intScannedDevices
+                Me.Cursor = (System.Windows.Forms.Cursors.Default)
                 dictDeviceNames.Clear()
                 MsgBox(MeldungAktual("Msg23"), MsgBoxStyle.Exclamation, "")
 
                 Exit Sub
             ElseIf dictSDeviceNames.ContainsKey(astrFoundDevices(row, 0)) Then
-                intNumberOfDevices = 0
-                Me.MyCursor = (System.Windows.Forms.Cursors.Default)
+                astrFoundDevices = astrScannedDevices
+                intNumberOfDevices = intScannedDevices
+                Me.Cursor = (System.Windows.Forms.Cursors.Default)
                 dictDeviceNames.Clear()
                 MsgBox(MeldungAktual("Msg23"), MsgBoxStyle.Exclamation, "")
                 Exit Sub
@@ -440,7 +450,8 @@ Partial Public Class ScanDialogue
 
     Private Sub xtblFoundDevices_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles xtblFoundDevices.CellClick
         'hide/uncover all rows belong to one IP
-        If Strings.Left(CStr(xtblFoundDevices.Item(0, e.RowIndex).Value), 2) = "+ " Then
+        ' A click on the header has RowIndex -1.
+        If e.RowIndex >= 0 AndAlso Strings.Left(CStr(xtblFoundDevices.Item(0, e.RowIndex).Value), 2) = "+ " Then
             Dim intRow As Integer
             Dim strIP As String = CStr(xtblFoundDevices.Item(1, e.RowIndex).Value)
             For intRow = e.RowIndex + 1 To xtblFoundDevices.Rows.Count - 1

@@ -277,10 +277,13 @@ Public Class ConfigDialogTests
                                       Next
                                       MoveIn(f, "QX-Modul", "Dehnung")
                                       dialog.xtbAusgewSig.ClearSelection()
+                                      ' Two cells of row 0 and one of row 2, so each row moves once
                                       dialog.xtbAusgewSig(1, 0).Selected = True
+                                      dialog.xtbAusgewSig(2, 0).Selected = True
                                       dialog.xtbAusgewSig(1, 2).Selected = True
                                       dialog.btnAb.PerformClick()
                                       moved.Add(Table(f))
+                                      dialog.xtbAusgewSig(2, 1).Selected = True
                                       dialog.btnAuf.PerformClick()
                                       moved.Add(Table(f))
                                       dialog.btnAbbrechen.PerformClick()
@@ -346,10 +349,10 @@ Public Class ConfigDialogTests
               .Answer(DialogResult.Yes) _
               .Answer(DialogResult.OK) _
               .Answer(DialogResult.OK) _
-              .On("ConfigDialog", Sub(f) ContextMenu(f, "PMX-Wand", "mItem2")) _
+              .On("ConfigDialog", Sub(f) ContextMenu(f, "PMX-Halle", "mItem2")) _
               .Answer(DialogResult.Yes) _
               .On("ConfigDialog", Sub(f)
-                                      deletedColor = Tree(f)("DPMX-Wand").ForeColor
+                                      deletedColor = Tree(f)("DPMX-Halle").ForeColor
                                       rows = Table(f)
                                       CType(f, ConfigDialog).btnScan.PerformClick()
                                   End Sub) _
@@ -359,11 +362,119 @@ Public Class ConfigDialogTests
         Assert.Equal("Tor_1", signalName)
         Assert.Equal("PMX-Halle (IP: 127.0.0.15)", nodeText)
         Assert.Equal(Drawing.Color.Red, deletedColor)
-        Assert.Equal(New String() {"1:Tor"}, rows)
+        ' The channel of the device whose IP address was changed goes with it.
+        Assert.Equal(New String() {"1:Druck"}, rows)
         Dim resources = Global.IxviZo.My.Resources.ResourceManager
-        Assert.Equal(New String() {resources.GetString("Msg8") & vbCrLf & "Druck", resources.GetString("Msg11"), resources.GetString("Msg5").Replace("{}", "PMX-Halle(127.0.0.15)"), resources.GetString("Msg10") & vbCrLf & "PMX-Halle", resources.GetString("Msg3").Replace("{}", "PMX-Wand"), resources.GetString("Disabled")}, driver.Messages)
+        Assert.Equal(New String() {resources.GetString("Msg8") & vbCrLf & "Druck", resources.GetString("Msg11"), resources.GetString("Msg5").Replace("{}", "PMX-Halle(127.0.0.15)"), resources.GetString("Msg10") & vbCrLf & "PMX-Halle", resources.GetString("Msg3").Replace("{}", "PMX-Halle"), resources.GetString("Disabled")}, driver.Messages)
         Dim xml As New XmlDocument
         xml.Load(_xml)
-        Assert.Equal("PMX-Wand", CType(xml.SelectSingleNode("/Measurement/DeleteDevice"), XmlElement).GetAttribute("Device"))
+        Assert.Equal("PMX-Halle", CType(xml.SelectSingleNode("/Measurement/DeleteDevice"), XmlElement).GetAttribute("Device"))
+    End Sub
+
+    <Fact>
+    Public Sub ScanDialogueKeepsItsDevicesAfterAClashAndAddsNothingWhenClosed()
+        Dim rowsAfterSort As Integer
+        Dim devicesShown As String() = Nothing
+        Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
+        driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
+              .On("ScanDialogue", Sub(f)
+                                      Dim tree As Tools.MultiSelectTreeView = CType(f, ScanDialogue).MultiSelectTreeView1
+                                      CType(f, ScanDialogue).cbxFamily.SelectedIndex = 1
+                                      ' The root and a device already in the dialog's tree
+                                      tree.SelectedNode = tree.Nodes("R")
+                                      tree.SelectNode(tree.Nodes("R").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith("PMX-Wand")))
+                                      CType(f, ScanDialogue).btnAdd.PerformClick()
+                                  End Sub) _
+              .Answer(DialogResult.OK) _
+              .On("ScanDialogue", Sub(f)
+                                      CType(Driver.Field(f, "objContextMenuScan"), ContextMenuStrip).Items(1).PerformClick()
+                                      rowsAfterSort = CType(f, ScanDialogue).xtblFoundDevices.RowCount
+                                      ' A click on a column header
+                                      f.GetType().GetMethod("xtblFoundDevices_CellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {Nothing, New DataGridViewCellEventArgs(0, -1)})
+                                      f.Close()
+                                  End Sub) _
+              .On("ConfigDialog", Sub(f)
+                                      devicesShown = Devices(f)
+                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                  End Sub)
+        Assert.Equal(-2, Show(driver))
+        Assert.Equal(2, rowsAfterSort)
+        Assert.Equal(New String() {"DPMX-Wand"}, devicesShown.Select(Function(d) d.Split("/"c)(0)))
+        Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg23"), driver.Messages.Single())
+    End Sub
+
+    <Fact>
+    Public Sub ADeviceThatCanNotBeReachedWhenItIsAddedIsReportedAndLeftOut()
+        Dim back As Action = Nothing
+        Dim devicesShown As String() = Nothing
+        Dim driver As New Driver
+        driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
+              .On("DeviceConfig", Sub(f)
+                                      Dim dialog As DeviceConfig = CType(f, DeviceConfig)
+                                      dialog.cbxFamily.SelectedIndex = 1
+                                      dialog.ebxIPAddress.Text = "127.0.0.14"
+                                      dialog.btnConnect.PerformClick()
+                                      back = Driver.Offline("127.0.0.14")
+                                      dialog.btnOk.PerformClick()
+                                  End Sub) _
+              .Answer(DialogResult.OK) _
+              .On("ConfigDialog", Sub(f)
+                                      devicesShown = Devices(f)
+                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                  End Sub)
+        Try
+            Assert.Equal(-2, Show(driver))
+        Finally
+            If back IsNot Nothing Then back()
+        End Try
+        Assert.Empty(devicesShown)
+        Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg5").Replace("{}", "PMX-Halle(127.0.0.14)"), driver.Messages.Single())
+    End Sub
+
+    <Fact>
+    Public Sub ARenamedDeviceThatCanNotBeReadAgainKeepsItsChannels()
+        Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
+        driver.On("ConfigDialog", Sub(f)
+                                      MoveIn(f, "PMX-Wand", "Druck")
+                                      CType(f, ConfigDialog).btnOk.PerformClick()
+                                  End Sub)
+        Assert.Equal(0, Show(driver))
+        ' The device has been renamed, and the row names a channel the device no longer has.
+        Dim xml As New XmlDocument
+        xml.Load(_xml)
+        CType(xml.SelectSingleNode("/Measurement/Device"), XmlElement).SetAttribute("Name", "Wand")
+        CType(xml.SelectSingleNode("/Measurement/MeasurementChannel"), XmlElement).SetAttribute("Channelname", "Druck alt")
+        xml.Save(_xml)
+
+        Dim shown As New List(Of String())
+        Dim back As Action = Nothing
+        driver = New Driver()
+        driver.On("ConfigDialog", Sub(f)
+                                      Dim dialog As ConfigDialog = CType(f, ConfigDialog)
+                                      shown.Add(Devices(f))
+                                      dialog.xtbAusgewSig.CurrentCell = dialog.xtbAusgewSig(1, 0)
+                                      dialog.btnSearchChannel.PerformClick()
+                                      dialog.btnScan.PerformClick()
+                                  End Sub) _
+              .On("ScanDialogue", Sub(f)
+                                      Dim tree As Tools.MultiSelectTreeView = CType(f, ScanDialogue).MultiSelectTreeView1
+                                      tree.SelectedNode = tree.Nodes("R").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith("PMX-Wand"))
+                                      back = Driver.Offline("127.0.0.12")
+                                      CType(f, ScanDialogue).btnAdd.PerformClick()
+                                  End Sub) _
+              .Answer(DialogResult.Yes) _
+              .Answer(DialogResult.OK) _
+              .On("ConfigDialog", Sub(f)
+                                      shown.Add(Devices(f))
+                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+                                  End Sub)
+        Try
+            Assert.Equal(-2, Show(driver))
+        Finally
+            If back IsNot Nothing Then back()
+        End Try
+        Assert.Equal(New String() {"DWand/VDruck"}, shown(0))
+        Assert.Equal(shown(0), shown(1))
+        Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg24").Replace("{}", "127.0.0.12"), driver.Messages.Last())
     End Sub
 End Class

@@ -77,6 +77,22 @@ Public Class Driver
     End Sub
 
     ''' <summary>
+    ''' Takes the simulated devices at ip off the network; the action returned puts them back.
+    ''' </summary>
+    Public Shared Function Offline(ByVal ip As String) As Action
+        Dim all As IList = CType(GetType(Seldavik.Api.Common.DaqEnvironment).Assembly.GetType("Seldavik.Api.SimulatedDevice").GetProperty("All").GetValue(Nothing), IList)
+        Dim online As Object() = all.Cast(Of Object)().ToArray()
+        For Each device As Object In online
+            Dim settings As Object = device.GetType().GetField("Settings").GetValue(device)
+            If CStr(settings.GetType().GetField("IpAddress").GetValue(settings)) = ip Then all.Remove(device)
+        Next
+        Return Sub()
+                   all.Clear()
+                   Array.ForEach(online, Sub(d) all.Add(d))
+               End Sub
+    End Function
+
+    ''' <summary>
     ''' A private field of a dialog.
     ''' </summary>
     Public Shared Function Field(ByVal o As Object, ByVal name As String) As Object
