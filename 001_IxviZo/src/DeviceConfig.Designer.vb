@@ -122,6 +122,7 @@ Partial Class DeviceConfig
         '
         'cbxFamily
         '
+        Me.cbxFamily.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cbxFamily.FormattingEnabled = True
         Me.cbxFamily.Location = New System.Drawing.Point(157, 51)
         Me.cbxFamily.Name = "cbxFamily"

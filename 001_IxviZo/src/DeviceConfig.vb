@@ -118,6 +118,8 @@ Public Class DeviceConfig
             dictSDeviceNames.Add(ElemDevice.Name, 0)
         Next
 
+        ' The close box counts as cancel.
+        intReturn = -2
         ShowDialog()
 
         If intReturn = 0 Then

@@ -409,6 +409,8 @@ Public Class ConfigDialogTests
         Dim devicesShown As String() = Nothing
         Dim driver As New Driver
         driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
+              .On("DeviceConfig", Sub(f) f.Close()) _
+              .On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
               .On("DeviceConfig", Sub(f)
                                       Dim dialog As DeviceConfig = CType(f, DeviceConfig)
                                       dialog.cbxFamily.SelectedIndex = 1
