@@ -20,7 +20,6 @@ Public Class ChannelConfig
     Private API As New MileTra.Exlib
     Private _sensorDBManagerForSeldavikSensorDatabase As ISensorDB
     Public TempDevices As List(Of IxviZo.Device)
-    Dim MyCursor As Cursor
 
     Private Declare Sub OutputDebugString Lib "kernel32" Alias "OutputDebugStringA" (ByVal lpOutputString As String)
 #End Region

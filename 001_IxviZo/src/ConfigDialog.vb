@@ -174,8 +174,6 @@ Partial Public Class ConfigDialog
     'Used to show if device gets deleted, to update list of current saved devices
     Private blnDeviceDeleted As Boolean
 
-
-    Private MyCursor As Cursor
 #End Region
 
 #Region "Suchfunktionen"

@@ -21,7 +21,6 @@ Public Class DeviceConfig
     Dim blnDeviceConnected As Boolean
     Private wDebugLevel As Integer
     Private _sensorDBManagerForSeldavikSensorDatabase As ISensorDB
-    Private MyCursor As Cursor
     Public TInternDevice As Device
 
     Private dictSDeviceNames As New Dictionary(Of String, Integer)

@@ -506,7 +506,6 @@ Partial Public Class ScanDialogue
         Next
     End Sub
 
-    Private MyCursor As Cursor
     Public TInternDevice As Device
     Public TempDevices As List(Of Device)
     Private dictDeviceNames As New Dictionary(Of String, Integer)

@@ -39,8 +39,8 @@ Public Class ChannelConfigTests
     End Function
 
     ''' <summary>
-    ''' Selects the sensor, presses the assign button, then closes with Ok (True), Abbrechen (False)
-    ''' or the close box (Nothing).
+    ''' Notes the sensor tree, selects the sensor, presses the assign button, notes the error shown
+    ''' ("" for none), then closes with Ok (True), Abbrechen (False) or the close box (Nothing).
     ''' </summary>
     Private Shared Function Assign(ByVal sensor As String, ByVal ok As Boolean?, ByVal tree As List(Of String), Optional ByVal before As Action = Nothing) As Action(Of Form)
         Return Sub(f)
@@ -99,12 +99,8 @@ Public Class ChannelConfigTests
         Dim shown As New List(Of String)
         Assert.Equal(-2, Show(New Driver().On("ChannelConfig", Assign("Kraft 50 kN", False, shown)), New Device, index:=1))
         Assert.NotEqual("", shown.Last())
-        Dim back As Action = Nothing
-        Try
-            Assert.Equal(-2, Show(New Driver().On("ChannelConfig", Assign("Kraft 50 kN", False, shown, Sub() back = Driver.Offline("127.0.0.12"))), New Device))
-        Finally
-            If back IsNot Nothing Then back()
-        End Try
+        Dim driver As New Driver
+        Assert.Equal(-2, Show(driver.On("ChannelConfig", Assign("Kraft 50 kN", False, shown, Sub() driver.Offline("127.0.0.12"))), New Device))
         Assert.Equal("Failed to connect to 127.0.0.12", shown.Last())
     End Sub
 

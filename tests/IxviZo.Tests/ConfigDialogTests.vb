@@ -145,6 +145,16 @@ Public Class ConfigDialogTests
         Return Tree(f).Cast(Of TreeNode)().Select(Function(n) n.Name & "/" & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Name))).ToArray()
     End Function
 
+    ''' <summary>
+    ''' Notes the devices of the tree, then presses Abbrechen.
+    ''' </summary>
+    Private Shared Function NoteDevicesAndCancel(ByVal shown As List(Of String())) As Action(Of Form)
+        Return Sub(f)
+                   shown.Add(Devices(f))
+                   CType(f, ConfigDialog).btnAbbrechen.PerformClick()
+               End Sub
+    End Function
+
     <Fact>
     Public Sub ASavedQuantumXBaseAndModuleComeBackWithTheirChannelsAndSaveUnchanged()
         Dim devicesShown As String() = Nothing
@@ -374,7 +384,7 @@ Public Class ConfigDialogTests
     <Fact>
     Public Sub ScanDialogueKeepsItsDevicesAfterAClashAndAddsNothingWhenClosed()
         Dim rowsAfterSort As Integer
-        Dim devicesShown As String() = Nothing
+        Dim shown As New List(Of String())
         Dim driver As Driver = Scan(New Driver(), 1, "PMX-Wand")
         driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnScan.PerformClick()) _
               .On("ScanDialogue", Sub(f)
@@ -393,20 +403,16 @@ Public Class ConfigDialogTests
                                       f.GetType().GetMethod("xtblFoundDevices_CellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {Nothing, New DataGridViewCellEventArgs(0, -1)})
                                       f.Close()
                                   End Sub) _
-              .On("ConfigDialog", Sub(f)
-                                      devicesShown = Devices(f)
-                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
-                                  End Sub)
+              .On("ConfigDialog", NoteDevicesAndCancel(shown))
         Assert.Equal(-2, Show(driver))
         Assert.Equal(2, rowsAfterSort)
-        Assert.Equal(New String() {"DPMX-Wand"}, devicesShown.Select(Function(d) d.Split("/"c)(0)))
+        Assert.Equal(New String() {"DPMX-Wand"}, shown(0).Select(Function(d) d.Split("/"c)(0)))
         Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg23"), driver.Messages.Single())
     End Sub
 
     <Fact>
     Public Sub ADeviceThatCanNotBeReachedWhenItIsAddedIsReportedAndLeftOut()
-        Dim back As Action = Nothing
-        Dim devicesShown As String() = Nothing
+        Dim shown As New List(Of String())
         Dim driver As New Driver
         driver.On("ConfigDialog", Sub(f) CType(f, ConfigDialog).btnAddDevice.PerformClick()) _
               .On("DeviceConfig", Sub(f) f.Close()) _
@@ -416,20 +422,13 @@ Public Class ConfigDialogTests
                                       dialog.cbxFamily.SelectedIndex = 1
                                       dialog.ebxIPAddress.Text = "127.0.0.14"
                                       dialog.btnConnect.PerformClick()
-                                      back = Driver.Offline("127.0.0.14")
+                                      driver.Offline("127.0.0.14")
                                       dialog.btnOk.PerformClick()
                                   End Sub) _
               .Answer(DialogResult.OK) _
-              .On("ConfigDialog", Sub(f)
-                                      devicesShown = Devices(f)
-                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
-                                  End Sub)
-        Try
-            Assert.Equal(-2, Show(driver))
-        Finally
-            If back IsNot Nothing Then back()
-        End Try
-        Assert.Empty(devicesShown)
+              .On("ConfigDialog", NoteDevicesAndCancel(shown))
+        Assert.Equal(-2, Show(driver))
+        Assert.Empty(shown(0))
         Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg5").Replace("{}", "PMX-Halle(127.0.0.14)"), driver.Messages.Single())
     End Sub
 
@@ -449,7 +448,6 @@ Public Class ConfigDialogTests
         xml.Save(_xml)
 
         Dim shown As New List(Of String())
-        Dim back As Action = Nothing
         driver = New Driver()
         driver.On("ConfigDialog", Sub(f)
                                       Dim dialog As ConfigDialog = CType(f, ConfigDialog)
@@ -461,20 +459,13 @@ Public Class ConfigDialogTests
               .On("ScanDialogue", Sub(f)
                                       Dim tree As Tools.MultiSelectTreeView = CType(f, ScanDialogue).MultiSelectTreeView1
                                       tree.SelectedNode = tree.Nodes("R").Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith("PMX-Wand"))
-                                      back = Driver.Offline("127.0.0.12")
+                                      driver.Offline("127.0.0.12")
                                       CType(f, ScanDialogue).btnAdd.PerformClick()
                                   End Sub) _
               .Answer(DialogResult.Yes) _
               .Answer(DialogResult.OK) _
-              .On("ConfigDialog", Sub(f)
-                                      shown.Add(Devices(f))
-                                      CType(f, ConfigDialog).btnAbbrechen.PerformClick()
-                                  End Sub)
-        Try
-            Assert.Equal(-2, Show(driver))
-        Finally
-            If back IsNot Nothing Then back()
-        End Try
+              .On("ConfigDialog", NoteDevicesAndCancel(shown))
+        Assert.Equal(-2, Show(driver))
         Assert.Equal(New String() {"DWand/VDruck"}, shown(0))
         Assert.Equal(shown(0), shown(1))
         Assert.Equal(Global.IxviZo.My.Resources.ResourceManager.GetString("Msg24").Replace("{}", "127.0.0.12"), driver.Messages.Last())

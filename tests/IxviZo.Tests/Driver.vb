@@ -7,6 +7,7 @@ Public Class Driver
     Private ReadOnly _steps As New Queue(Of KeyValuePair(Of String, Action(Of Form)))
     Private _lastStep As DateTime
     Private _failure As Exception
+    Private _online As Action
     Public ReadOnly Messages As New List(Of String)
 
     Public Shared Sub Init()
@@ -41,6 +42,7 @@ Public Class Driver
             show()
         Finally
             timer.Dispose()
+            If _online IsNot Nothing Then _online()
         End Try
         If _failure IsNot Nothing Then Throw New Exception("Step failed", _failure)
         Assert.Equal(0, _steps.Count)
@@ -77,20 +79,20 @@ Public Class Driver
     End Sub
 
     ''' <summary>
-    ''' Takes the simulated devices at ip off the network; the action returned puts them back.
+    ''' Takes the simulated devices at ip off the network until Run ends.
     ''' </summary>
-    Public Shared Function Offline(ByVal ip As String) As Action
+    Public Sub Offline(ByVal ip As String)
         Dim all As IList = CType(GetType(Seldavik.Api.Common.DaqEnvironment).Assembly.GetType("Seldavik.Api.SimulatedDevice").GetProperty("All").GetValue(Nothing), IList)
         Dim online As Object() = all.Cast(Of Object)().ToArray()
         For Each device As Object In online
             Dim settings As Object = device.GetType().GetField("Settings").GetValue(device)
             If CStr(settings.GetType().GetField("IpAddress").GetValue(settings)) = ip Then all.Remove(device)
         Next
-        Return Sub()
-                   all.Clear()
-                   Array.ForEach(online, Sub(d) all.Add(d))
-               End Sub
-    End Function
+        _online = Sub()
+                      all.Clear()
+                      Array.ForEach(online, Sub(d) all.Add(d))
+                  End Sub
+    End Sub
 
     ''' <summary>
     ''' A private field of a dialog.
