@@ -36,8 +36,7 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
             Application excelApp = new Application();
             Workbook excelWorkbook = null;
             Range rangeData = null;
-            var connectionstringPostgres = language;
-            var dt = new ProgressImportForm();
+            var progressForm = new ProgressImportForm();
             try
             {
                 Worksheet worksheet = null;
@@ -50,7 +49,7 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                 for (int i = 1; i <= excelWorkbook.Worksheets.Count; i++)
                 {
 
-                    if (((Worksheet)excelWorkbook.Worksheets[i]).Name == connectionstringPostgres)
+                    if (((Worksheet)excelWorkbook.Worksheets[i]).Name == language)
                     {
                         worksheet = (Worksheet)excelWorkbook.Worksheets[i];
                         break;
@@ -68,17 +67,17 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                 int totalRow = rangeData.Rows.Count;
                 // Row 1 is a header, so for 10 used rows the bar moves from 2 to 10 against a
                 // maximum of 10.
-                dt.SetMaximum(totalRow);
-                dt.Show();
+                progressForm.SetMaximum(totalRow);
+                progressForm.Show();
                 //Read the rows after the header row
                 for (int i = 2; i <= totalRow; i++)
                 {
                     //Get command
-                    var postgreDbCommand = ((Range)rangeData.Cells[i, 5]).Value2.ToString();
-                    sqlString.AppendLine(postgreDbCommand);
-                    dt.SetCurrentValue(i);
+                    var sqlCommand = ((Range)rangeData.Cells[i, 5]).Value2.ToString();
+                    sqlString.AppendLine(sqlCommand);
+                    progressForm.SetCurrentValue(i);
                 }
-                dt.Close();
+                progressForm.Close();
             }
             catch (Exception)
             {
@@ -88,7 +87,7 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
             }
             finally
             {
-                dt.Dispose();
+                progressForm.Dispose();
                 //Close the Workbook
                 if (excelWorkbook != null)
                 {
@@ -126,7 +125,7 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
         public static string GetLanguageFromExcelFile(string filename, string language)
         {
             // Builds one UPDATE statement per row from columns 1, 2 and 4. Column 3 is not read.
-            using (var dt = new ProgressImportForm())
+            using (var progressForm = new ProgressImportForm())
             {
                 var sqlString = new StringBuilder();
                 // A whitespace-only language also returns an empty string here.
@@ -139,7 +138,6 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                 Application excelApp = new Application();
                 Workbook excelWorkbook = null;
                 Range rangeData = null;
-                var connectionstringPostgres = language;
                 try
                 {
                     Worksheet worksheet = null;
@@ -150,7 +148,7 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                     for (int i = 1; i <= excelWorkbook.Worksheets.Count; i++)
                     {
 
-                        if (((Worksheet)excelWorkbook.Worksheets[i]).Name == connectionstringPostgres)
+                        if (((Worksheet)excelWorkbook.Worksheets[i]).Name == language)
                         {
                             worksheet = (Worksheet)excelWorkbook.Worksheets[i];
                             break;
@@ -164,17 +162,17 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                     // column A wherever UsedRange starts.
                     rangeData = worksheet.UsedRange;
                     int totalRow = rangeData.Rows.Count;
-                    dt.SetMaximum(totalRow);
-                    dt.Show();
+                    progressForm.SetMaximum(totalRow);
+                    progressForm.Show();
                     //Read the rows after the header row
                     for (int i = 2; i <= totalRow; i++)
                     {
                         //Get data
-                        var translationId = ((object)((Range)worksheet.Cells[i, 1]).Value2)?.ToString().Replace("'", "''") ?? "";
+                        var translationId = ((Range)worksheet.Cells[i, 1]).Value2?.ToString().Replace("'", "''") ?? "";
                         // Single quotes are doubled so the text stays inside a SQL string literal,
                         // e.g. it's becomes it''s.
-                        var isoCode = ((object)((Range)worksheet.Cells[i, 2]).Value2)?.ToString().Replace("'", "''") ?? "";
-                        var description = ((object)((Range)worksheet.Cells[i, 4]).Value2)?.ToString().Replace("'", "''") ?? "";
+                        var isoCode = ((Range)worksheet.Cells[i, 2]).Value2?.ToString().Replace("'", "''") ?? "";
+                        var description = ((Range)worksheet.Cells[i, 4]).Value2?.ToString().Replace("'", "''") ?? "";
 
                         // Rows missing an id, ISO code or description produce no statement.
                         if (string.IsNullOrWhiteSpace(translationId) || string.IsNullOrWhiteSpace(isoCode) || string.IsNullOrWhiteSpace(description))
@@ -194,9 +192,9 @@ namespace Seldavik.Api.SensorDB.CommandLineClient
                         var sqlCommand = String.Format("UPDATE translation SET description ='{0}' WHERE TranslationID = {1} AND IsoCode = '{2}'", description, numericTranslationId, isoCode);
                         sqlString.AppendLine(sqlCommand);
                         // Skipped rows do not move the progress bar.
-                        dt.SetCurrentValue(i);
+                        progressForm.SetCurrentValue(i);
                     }
-                    dt.Close();
+                    progressForm.Close();
                 }
                 catch (Exception)
                 {
