@@ -145,12 +145,12 @@ namespace MileTra
                 Trace.WriteLine("API: Reset");
 
             //cleanup all devices and objects
-            for (int i = 0; i < 4; i++)
+            for (int i = 0; i < SELDAVIKMeasurements.Length; i++)
             {
                 SELDAVIKMeasurements[i].daqMeasurement.Dispose();
             }
 
-            for (int i = 0; i < 4; i++)
+            for (int i = 0; i < SELDAVIKMeasurements.Length; i++)
             {
                 SELDAVIKMeasurements[i].daqMeasurement = new DaqMeasurement();
                 SELDAVIKMeasurements[i].SELDAVIKSignals = new List<Signal>();
@@ -182,7 +182,7 @@ namespace MileTra
             Seldavik.Api.Common.Messaging.MessageBroker.DeviceDisconnected -= MessageBroker_DeviceDisconnected;
 
             //cleanup all devices and objects
-            for (int i = 0; i < 4; i++)
+            for (int i = 0; i < SELDAVIKMeasurements.Length; i++)
             {
                 SELDAVIKMeasurements[i].daqMeasurement.Dispose();
             }
@@ -227,7 +227,7 @@ namespace MileTra
                 MeasurementStopped = new bool[4];
                 MeasurementStarted = new bool[4];
 
-                for (int i = 0; i < 4; i++)
+                for (int i = 0; i < SELDAVIKMeasurements.Length; i++)
                 {
                     SELDAVIKMeasurements[i].daqMeasurement = new DaqMeasurement();
                     SELDAVIKMeasurements[i].SELDAVIKSignals = new List<Signal>();
@@ -451,9 +451,9 @@ namespace MileTra
             {
                 Devices[i, 0] = device.Name.PadRight(22);
                 Devices[i, 1] = device.SerialNo.PadRight(16);
-                Devices[i, 2] = ((device.ConnectionInfo as EthernetConnectionInfo)).IpAddress.PadRight(16);
+                Devices[i, 2] = (device.ConnectionInfo as EthernetConnectionInfo).IpAddress.PadRight(16);
                 Devices[i, 3] = device.FamilyName.PadRight(22);
-                Devices[i, 4] = ((device.ConnectionInfo as EthernetConnectionInfo)).Port.ToString();
+                Devices[i, 4] = (device.ConnectionInfo as EthernetConnectionInfo).Port.ToString();
                 if (device.FirmwareVersion != null)
                     Devices[i, 5] = device.FirmwareVersion.PadRight(22);
                 else
@@ -473,7 +473,7 @@ namespace MileTra
                     foreach (Connector connector in device.Connectors)
                     {
                         if (intDebug > 0)
-                            Trace.WriteLine(string.Format("API: Scan Test: Connector is {0}", (connector).Channels[0].GetType().ToString()));
+                            Trace.WriteLine(string.Format("API: Scan Test: Connector is {0}", connector.Channels[0].GetType().ToString()));
                     }
                 }
                 i++;
@@ -813,7 +813,7 @@ namespace MileTra
             try
             {
                 List<Problem> problems = new List<Problem>();
-                if ((_daqEnvironment.Connect(Devices[DeviceNo], out problems)))
+                if (_daqEnvironment.Connect(Devices[DeviceNo], out problems))
                 {
                     if (intDebug > 0)
                         Trace.WriteLine(string.Format("API: Device {0} is connected", Devices[DeviceNo].Name));
@@ -864,7 +864,7 @@ namespace MileTra
             try
             {
                 List<Problem> problems = new List<Problem>();
-                if ((_daqEnvironment.Connect(Devices[DeviceNo], out problems)))
+                if (_daqEnvironment.Connect(Devices[DeviceNo], out problems))
                 {
                     if (intDebug > 0)
                         Trace.WriteLine(string.Format("API: Device {0} is connected", Devices[DeviceNo].Name));
@@ -911,7 +911,7 @@ namespace MileTra
             try
             {
                 List<Problem> problems = new List<Problem>();
-                if ((_daqEnvironment.Connect(devDevice, out problems)))
+                if (_daqEnvironment.Connect(devDevice, out problems))
                 {
                     if (intDebug > 0)
                         Trace.WriteLine(string.Format("API: Device {0} is connected", devDevice.Name));
@@ -1029,13 +1029,13 @@ namespace MileTra
             }
             List<Problem> problems;
             List<decimal> samplerateList;
-            decimal bestSources;
-            foreach (Signal Value in signals)
+            decimal bestSamplerate;
+            foreach (Signal signal in signals)
             {
-                Value.SampleRate = (decimal)Samplerate;
+                signal.SampleRate = (decimal)Samplerate;
                 try
                 {
-                    SELDAVIKMeasurements[0].SELDAVIKSignals.Add(Value);
+                    SELDAVIKMeasurements[0].SELDAVIKSignals.Add(signal);
                 }
                 catch (Exception ex)
                 {
@@ -1044,7 +1044,7 @@ namespace MileTra
                 }
                 try
                 {
-                    Devices[DeviceNo].AssignSignal(Value, out problems);
+                    Devices[DeviceNo].AssignSignal(signal, out problems);
                     if (problems.Count > 0)
                     {
                         Trace.WriteLine(string.Format("API: Problems in AddToMeasurement:"));
@@ -1053,10 +1053,10 @@ namespace MileTra
                             Trace.WriteLine(string.Format("API: Problem: {0}", problem.Message));
                             if (!problem.Message.ToLower().Contains("the frequency of the filter"))
                             {
-                                samplerateList = Devices[DeviceNo].GetSupportedSampleRates(Value, false);
-                                var demandedSamplerate = Value.SampleRate;
-                                bestSources = samplerateList.OrderBy(item => Math.Abs(demandedSamplerate - item)).First();
-                                SetSamplerate = (double)bestSources;
+                                samplerateList = Devices[DeviceNo].GetSupportedSampleRates(signal, false);
+                                var demandedSamplerate = signal.SampleRate;
+                                bestSamplerate = samplerateList.OrderBy(item => Math.Abs(demandedSamplerate - item)).First();
+                                SetSamplerate = (double)bestSamplerate;
                             }
                         }
                         if (problems.HasError())
@@ -1102,7 +1102,7 @@ namespace MileTra
                 try
                 {
                     //ACHTUNG Zeitverzögerung MGC
-                    for (int i = 1; i < 2000; i++)
+                    for (int i = 1; i < Devices.Length; i++)
                     {
                         if (Devices[i] == null)
                         {
@@ -1261,7 +1261,7 @@ namespace MileTra
         private int FillMeasurementBuffer()
         {
             int ErrorCode;
-            int iTemp;
+            int valueCount;
             int i = 0;
 
             ErrorCode = 0;
@@ -1281,7 +1281,7 @@ namespace MileTra
 
             // Für jeden Task den Maximalwert bestimmen-----------------------------
             int NumberOfSignals = SELDAVIKMeasurements[0].SELDAVIKSignals.Count;
-            int maxRiterator = 0;
+            int maxValueCount = 0;
             bufferOrder = 0;
             int SigCounter = 1;
             for (int ch = 0; ch < NumberOfSignals; ch++)
@@ -1294,27 +1294,27 @@ namespace MileTra
                     SigCounter = 1;
                 }
                 SigCounter++;
-                iTemp = ((MeasurementValuesBase<double>)SELDAVIKMeasurements[0].SELDAVIKSignals[ch].ContinuousMeasurementValues).UpdatedValueCount;
-                arrNumberOfValues[i] = iTemp;
-                if ((intDebug == 3) && (iTemp > 0))
+                valueCount = ((MeasurementValuesBase<double>)SELDAVIKMeasurements[0].SELDAVIKSignals[ch].ContinuousMeasurementValues).UpdatedValueCount;
+                arrNumberOfValues[i] = valueCount;
+                if ((intDebug == 3) && (valueCount > 0))
                 {
-                    Trace.WriteLine(string.Format("API: UpdatedValueCount Task {0}: {1} ", i, iTemp));
-                    Trace.WriteLine(string.Format("API: UpdatedValueCount Signal {0}: {1} ", ch, iTemp));
+                    Trace.WriteLine(string.Format("API: UpdatedValueCount Task {0}: {1} ", i, valueCount));
+                    Trace.WriteLine(string.Format("API: UpdatedValueCount Signal {0}: {1} ", ch, valueCount));
                 }
                 if (intDebug > 3)
                 {
-                    Trace.WriteLine(string.Format("API: UpdatedValueCount Task {0}: {1} ", i, iTemp));
-                    Trace.WriteLine(string.Format("API: UpdatedValueCount Signal {0}: {1} ", ch, iTemp));
+                    Trace.WriteLine(string.Format("API: UpdatedValueCount Task {0}: {1} ", i, valueCount));
+                    Trace.WriteLine(string.Format("API: UpdatedValueCount Signal {0}: {1} ", ch, valueCount));
                 }
-                if (iTemp > maxRiterator)
-                    maxRiterator = iTemp;
+                if (valueCount > maxValueCount)
+                    maxValueCount = valueCount;
             }
             // Buffer für alle Messungen löschen--------------------------------------
             SignalBuffer = null;
             GC.Collect();
 
             // Buffer (neu)erstellen--------------------------------------------------
-            SignalBuffer = new double[4, NumberOfSignals, maxRiterator];
+            SignalBuffer = new double[SELDAVIKMeasurements.Length, NumberOfSignals, maxValueCount];
 
             // Messwerte reinkopieren-------------------------------------------------
             bufferOrder = 0;
@@ -1375,7 +1375,6 @@ namespace MileTra
         {
             Thread[] Arbeiter;
 
-            int stackSize = intStacksize;
             Worker w = new Worker();
             Arbeiter = new Thread[20];
 
@@ -1383,7 +1382,7 @@ namespace MileTra
             {
                 for (int i = 0; i < 5; i++)
                 {
-                    Arbeiter[i] = new Thread(new ThreadStart(w.DoWork), stackSize);
+                    Arbeiter[i] = new Thread(new ThreadStart(w.DoWork), intStacksize);
                     Arbeiter[i].Name = "Arbeiter";
                     Arbeiter[i].IsBackground = true;
                     Arbeiter[i].Priority = ThreadPriority.AboveNormal;
