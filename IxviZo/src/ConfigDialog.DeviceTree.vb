@@ -36,10 +36,8 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
     Private Sub RefreshDevices()
         ' SelectedNode must not be Nothing here. EditTreeItems checks this before calling.
         treeVerfSig.SelectedNode.Collapse()
-        Dim TempDevice As New Device
-        Dim tempConnector As New Connector
+        Dim TempDevice As Device
         Dim objDeviceConfig As New DeviceConfig
-        Dim objChannelConfig As New ChannelConfig
         Dim TempDeviceList As New List(Of Device)
         Dim blnAnyError As String = ""
         Cursor = Cursors.WaitCursor
@@ -51,7 +49,6 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         Next
         For Each TempDevice In TempDeviceList
             Application.DoEvents()
-            Dim strDeviceName = TempDevice.Name
             intReturn = objDeviceConfig.ShowDeviceConfigDialog(TempDevice, Devices, isInput, False, strSelectedFamily, wDebugLevel, True)
             If intReturn = 0 Then
                 If Not 0 = HandleDevices(TempDevice, Devices, True) Then
@@ -88,11 +85,8 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
             Exit Sub
         Else
             treeVerfSig.SelectedNode.Collapse()
-            Dim TempDevice As New Device
-            Dim tempConnector As New Connector
+            Dim TempDevice As Device
             Dim objDeviceConfig As New DeviceConfig
-            Dim objChannelConfig As New ChannelConfig
-            Dim strDeviceName As String
             If Strings.Left(treeVerfSig.SelectedNode.Name, 1) = "V" Then Exit Sub
             If Strings.Left(treeVerfSig.SelectedNode.Name, 1) = "D" Then
                 Cursor = Cursors.WaitCursor
@@ -105,7 +99,6 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                     Cursor = Cursors.Default
                     Exit Sub 'Device ist global, kann nicht editiert werden
                 End If
-                strDeviceName = TempDevice.Name
                 Cursor = Cursors.Default
                 intReturn = objDeviceConfig.ShowDeviceConfigDialog(TempDevice, Devices, isInput, False, strSelectedFamily, wDebugLevel, True)
                 If intReturn = 0 Then
@@ -274,7 +267,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                         End While
                         Devices.Add(TempDevice)
                     Else
-                        Dim TempDevice1 As New Device
+                        Dim TempDevice1 As Device
                         TempDevice1 = Devices.Find(Function(t) t.SerialNumber = TempDevice.SerialNumber)
                         If TempDevice1.blnIsDeleted = True Then
                             MsgBox(Replace(MeldungAktual("Msg14"), "{}", TempDevice1.Name) & vbCrLf & MeldungAktual("Msg15"), MsgBoxStyle.Information)
@@ -282,7 +275,6 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                             Dim strMessageText As String = Replace(MeldungAktual("Txt3a"), "{}", TempDevice1.IPAddress)
                             If MsgBox(strMessageText, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "") = vbYes Then
                                 'Read the device information again, to make sure, nothing is changed
-                                Dim TempDevice2 As New Device
                                 ' The stale entry is removed before the device is re-read. Its
                                 ' list position and DeviceIndex are carried over, so the refreshed
                                 ' device takes the same place and index as before.
@@ -305,7 +297,6 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                                     OutputDebugString("Lib: ReScany: TDevice.DeviceIndex: " & TempDevice.DeviceIndex & ", TempDevice.DeviceIndex: " & TempDevice1.DeviceIndex & ", intIndex: " & tempint)
                                 End If
                                 treeVerfSig_EventInitialize()
-                                TempDevice2 = Nothing
                             End If
                         End If
                     End If
@@ -314,8 +305,8 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         End If
         ' Runs even when the scan found no devices.
         API.Reset()
-        Dim TempDevice3 As New Device
-        Dim TempConnector1 As New Connector
+        Dim TempDevice3 As Device
+        Dim TempConnector1 As Connector
         For Each TempDevice3 In Devices
             If wDebugLevel > 3 Then
                 OutputDebugString("Lib: Scan: " & TempDevice3.Name & ", DeviceIndex: " & TempDevice3.DeviceIndex)

@@ -173,7 +173,6 @@ Partial Public Class ConfigDialog
     If mItem.Text = mItem3.Text Then
       Dim strOldIP As String
 
-      aDevice = New Device
       ' Finds the device whose name equals the node key. If none matches, nothing changes.
       aDevice = Devices.Find(Function(q As Device) q.Name = Microsoft.VisualBasic.Right(treeVerfSig.SelectedNode.Name, Len(treeVerfSig.SelectedNode.Name) - 1))
       If Not IsNothing(aDevice) Then
@@ -196,7 +195,6 @@ Partial Public Class ConfigDialog
 
   Private Sub DeleteDevice(ByVal DeviceNode As TreeNode)
     Dim aDevice As Device
-    aDevice = New Device
     aDevice = Devices.Find(Function(q As Device) q.Name = Microsoft.VisualBasic.Right(DeviceNode.Name, Len(DeviceNode.Name) - 1))
     If Not IsNothing(aDevice) Then
       DeviceNode.Nodes.Clear()
@@ -208,12 +206,7 @@ Partial Public Class ConfigDialog
 
   Private Sub RemoveDevice(ByVal DeviceNode As TreeNode)
     Dim aDevice As Device
-    Dim aVariable As Variable
     Dim aConnector As Connector
-
-    aDevice = New Device
-    aVariable = New Variable
-    aConnector = New Connector
 
     aDevice = Devices.Find(Function(q As Device) q.Name = Microsoft.VisualBasic.Right(DeviceNode.Name, Len(DeviceNode.Name) - 1))
 

@@ -78,8 +78,8 @@ Partial Public Class ConfigDialog
         ' Cleared so that only duplicates from this pass are reported.
         MultipleChannelNames = ""
 
-        Dim oKan As Device = New Device
-        Dim oSubKan As Connector = New Connector
+        Dim oKan As Device
+        Dim oSubKan As Connector
 
         dictKan.Clear()
 
@@ -111,17 +111,15 @@ Partial Public Class ConfigDialog
             OutputDebugString("ChannelsRead(xmlEDoc As XmlDocument)")
         End If
 
-        Dim oDev As Device = New Device
-        Dim oCon As Connector = New Connector
+        Dim oDev As Device
+        Dim oCon As Connector
         Dim oENode As XmlNode
-        Dim oCon2 As Connector = New Connector
+        Dim oCon2 As Connector
         Dim oAttri As XmlAttribute
         Dim intNumberOfElements As Integer
         Dim strContent()() As String
         ' The root must be Measurement. Otherwise oENode is Nothing and the loop below throws.
         oENode = xmlEDoc.SelectSingleNode("/Measurement")
-
-        oCon2.Channelname = ""
 
         Dim blnActiveChanErr As Boolean = False
 
@@ -376,8 +374,6 @@ Partial Public Class ConfigDialog
             OutputDebugString("Lib: treeVerfSig_EventInitialize()")
         End If
 
-        Dim strTempPath As String = System.IO.Path.GetTempPath()
-
         treeVerfSig.Nodes.Clear()
         ' FillTree finds the root by the key "R".
         treeVerfSig.Nodes.Add("R", MeldungAktual("msgTitle"))
@@ -405,8 +401,8 @@ Partial Public Class ConfigDialog
         Dim oNeuerNode As TreeNode
         Dim oRNode As TreeNode
         Dim strDevice As String
-        Dim oKan As Device = New Device
-        Dim oSubKan As Connector = New Connector
+        Dim oKan As Device
+        Dim oSubKan As Connector
 
         treeVerfSig.Visible = False
 

@@ -131,8 +131,8 @@ Partial Public Class ConfigDialog
     ''' and mark the channels that were not found
     ''' </summary>
     Private Sub CheckChannelList()
-        Dim TDevice As New Device
-        Dim TConnector As New Connector
+        Dim TDevice As Device
+        Dim TConnector As Connector
         Dim blnConnectorError As Boolean
         Dim blnAnalogInSameMGC As Boolean
         Dim blnCANInSameDevice As Boolean
@@ -270,7 +270,6 @@ Partial Public Class ConfigDialog
     ''' to the XML file
     ''' </summary>
     Private Function SetXMLFile() As Integer
-        Dim _SavedDevices As New List(Of String)
         Dim _Connector As XmlElement
         Dim _Device As XmlElement
         Dim _Node As XmlNodeList
@@ -279,8 +278,8 @@ Partial Public Class ConfigDialog
         Dim i, j As Integer
         Dim k As Integer
         Dim y As XmlNode
-        Dim TDevice As New Device
-        Dim TConnector As New Connector
+        Dim TDevice As Device
+        Dim TConnector As Connector
         Dim strNoConnector As String
         Dim Objkx, Objkv As Integer
 
@@ -527,7 +526,6 @@ Partial Public Class ConfigDialog
             End While
             Devices.Add(TDevice)
         Else
-            TDevInTree = New Device
             If (TDevice.Family = "quantumx") Then
                 If (TDevice.Port > 5001) Then
                     TDevInTree = Devices.Find(AddressOf FindDeviceSerialNumberAutoPortFix)
@@ -549,7 +547,6 @@ Partial Public Class ConfigDialog
                 If MsgBox(strQuest, MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then blnConnect = True
             End If
             If blnConnect Then
-                Dim DeleteDevice As New Device
                 Dim DeleteIndex As Integer
                 ' The position is read before Devices.Remove, because IndexOf no longer finds the
                 ' old device afterwards. AddDevice then gets the old slot.
@@ -571,7 +568,6 @@ Partial Public Class ConfigDialog
                     TDevice.DeviceIndex = TDevInTree.DeviceIndex
                     AddDevice(TDevice, DeleteIndex)
                     treeVerfSig_EventInitialize()
-                    DeleteDevice = Nothing
                 Else
                     MsgBox(Replace(MeldungAktual("Msg5"), "{}", TDevice.Name + "(" & TDevice.IPAddress + ")"), MsgBoxStyle.Information)
                 End If
@@ -586,8 +582,6 @@ Partial Public Class ConfigDialog
             Dim MeasureDevice As Device
             Dim MeasureConnector As Connector
             API.Reset()
-            MeasureDevice = New Device
-            MeasureConnector = New Connector
             For Each MeasureDevice In Devices
                 If wDebugLevel > 3 Then OutputDebugString("Lib: Scan: " & MeasureDevice.Name & ", DeviceIndex: " & MeasureDevice.DeviceIndex)
                 For Each MeasureConnector In MeasureDevice.Connectors

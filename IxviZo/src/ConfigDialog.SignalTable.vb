@@ -19,16 +19,12 @@ Partial Public Class ConfigDialog
     '******************************************************************
     Private Sub btnInListe_Click(ByVal sender As Object, _
                                  ByVal e As System.EventArgs) Handles btnInListe.Click
-        Dim Listenname As String
         Dim blnFound As Boolean, blnIsBridge As Boolean, blnIsBattery As Boolean, blnIsCAN As Boolean
         Dim loopX As Object
-        Dim tagU As String
-        Dim strSignalName As String
-        Dim TVariable As New Device
-        Dim TConnector As New Connector
+        Dim TVariable As Device
+        Dim TConnector As Connector
 
         Dim tbWarning As String = ""     ' channelname of connectors in use list
-        Dim strMessage As String = ""
 
         ' The keys are copied into a list so that each checked node can be reached by position,
         ' since a Dictionary has no index.
@@ -57,7 +53,6 @@ Partial Public Class ConfigDialog
                         strAktDev = Strings.Right(tvwNodeCol(keys(loopX)).Parent.Parent.Name, _
                                           Len(tvwNodeCol(keys(loopX)).Parent.Parent.Name) - 1)
                     End If
-                    Listenname = strAktDev
                     blnFound = False
                     TVariable = Devices.Find(AddressOf FindDeviceListname)
                     If Not IsNothing(TVariable) Then
@@ -107,8 +102,7 @@ Partial Public Class ConfigDialog
                                 TConnector.Devicename = TVariable.SerialNumber
                                 TConnector.Deviceindex = TVariable.DeviceIndex
                                 TConnector.blnUsed = True
-                                tagU = TConnector.Channelname
-                                TConnector.Signalname = tagU
+                                TConnector.Signalname = TConnector.Channelname
                                 ' in Excel Datentabelle sind keine Punkte als Zeichen in Spaltenname zulässig!
                                 TConnector.Signalname = Replace(TConnector.Signalname, ".", "-")
                                 ' EXA_1 BCC-TI.1.1.CH_015.RMS.SCALEDVALUE
@@ -196,8 +190,6 @@ Partial Public Class ConfigDialog
     ''' An empty cell compares equal to an empty name.
     ''' </summary>
     Private Function IsAlreadyInList(ByVal strSignalName As String, ByVal intRowNumber As Integer) As Boolean
-        Dim intCount As Integer = 0
-        Dim intLenName As Integer = strSignalName.Length
         Dim loopX As Integer
         Dim blnResult As Boolean = False
         For loopX = 0 To xtbAusgewSig.RowCount - 1
@@ -494,19 +486,7 @@ Partial Public Class ConfigDialog
         ' Locals: 
 
         Dim intI As Integer = 0
-        Dim strIPNumber As String
-        Dim intIPPort As UInt32
-        Dim tIndex As ULong = 0
-        Dim strTemp1(255) As Byte
-        Dim strTemp2(255) As Char
-        Dim cList1(1025) As Char
-        Dim cList2(1025) As Char
-        Dim strConnector_Default(256) As Char
-        Dim aConnector(256) As Byte
-        Dim duration As Integer
-        Dim endX As Double
-        Dim TVariable As New Variable
-        Dim TConnector As New Connector
+        Dim TConnector As Connector
 
         ' Functionname and end condition
         If TDevice.Name = "" Then Exit Sub
@@ -585,7 +565,6 @@ Partial Public Class ConfigDialog
         Dim infos As FieldInfo() = myType.GetFields(BindingFlags.Public Or BindingFlags.Instance)
         Dim myContent As [String]() = New [String](infos.Length - 1) {}
         Dim myFields As [String]() = New [String](infos.Length - 1) {}
-        Dim x As String
         Dim y As Object
         For i = 0 To infos.Length - 1
             y = infos(i).GetValue(pInstance)
