@@ -46,9 +46,9 @@ Partial Public Class ScanDialogue
             dictSDeviceNames.Add(Dev.Name, 0)
         Next
 
-        xtblFoundDevices.Columns(0).HeaderText = CType(MeldungAktual("xtblFoundDevicesCol0"), String)
-        xtblFoundDevices.Columns(1).HeaderText = CType(MeldungAktual("xtblFoundDevicesCol1"), String)
-        xtblFoundDevices.Columns(2).HeaderText = CType(MeldungAktual("xtblFoundDevicesCol2"), String)
+        xtblFoundDevices.Columns(0).HeaderText = MeldungAktual("xtblFoundDevicesCol0")
+        xtblFoundDevices.Columns(1).HeaderText = MeldungAktual("xtblFoundDevicesCol1")
+        xtblFoundDevices.Columns(2).HeaderText = MeldungAktual("xtblFoundDevicesCol2")
 
         ' Family is matched in lower case. An unknown non-empty value keeps index 0 but still
         ' locks the combo box.
@@ -65,7 +65,7 @@ Partial Public Class ScanDialogue
         End If
         xtblFoundDevices.ClearSelection()
         If wDebugLevel > 3 Then
-            OutputDebugString("xtblFoundDevices.SelectedCells.Count: " & CStr(xtblFoundDevices.SelectedCells.Count))
+            OutputDebugString("xtblFoundDevices.SelectedCells.Count: " & xtblFoundDevices.SelectedCells.Count)
         End If
 
         CreateKontextMenu()
@@ -80,7 +80,7 @@ Partial Public Class ScanDialogue
         If intReturn = 0 Then
             ' The family is returned in lower case, the same form that the Select Case above
             ' expects.
-            Family = CStr(cbxFamily.SelectedItem.ToLower)
+            Family = cbxFamily.SelectedItem.ToLower
             astrDevices = astrFoundDevices
         End If
 
@@ -89,13 +89,13 @@ Partial Public Class ScanDialogue
 
     Public Sub CreateKontextMenu()
         ' Each call appends three more items to the same menu.
-        mItem1 = CreateMenuItem(CStr(MeldungAktual("ScanmItem1")))
+        mItem1 = CreateMenuItem(MeldungAktual("ScanmItem1"))
         objContextMenuScan.Items.Add(mItem1)
 
-        mItem2 = CreateMenuItem(CStr(MeldungAktual("ScanmItem2")))
+        mItem2 = CreateMenuItem(MeldungAktual("ScanmItem2"))
         objContextMenuScan.Items.Add(mItem2)
 
-        mItem3 = CreateMenuItem(CStr(MeldungAktual("ScanmItem3")))
+        mItem3 = CreateMenuItem(MeldungAktual("ScanmItem3"))
         objContextMenuScan.Items.Add(mItem3)
     End Sub
 
@@ -136,7 +136,6 @@ Partial Public Class ScanDialogue
         If wDebugLevel > 3 Then
             OutputDebugString("Scandialog FillTable")
         End If
-        Dim dblTempFindings(1) As Integer
         dictIPs.Clear()
         dictCX27.Clear()
         Dim selectedFamily As String = ""
@@ -150,7 +149,7 @@ Partial Public Class ScanDialogue
         End Select
         MultiSelectTreeView1.Nodes.Clear()
         ' The root is keyed "R". The mouse and collapse handlers find it by that key.
-        MultiSelectTreeView1.Nodes.Add("R", CType(MeldungAktual("msgTitle"), String))
+        MultiSelectTreeView1.Nodes.Add("R", MeldungAktual("msgTitle"))
         Dim rootNode As TreeNode = MultiSelectTreeView1.Nodes("R")
         ' Clears the rows of the previous family before the refill.
         xtblFoundDevices.RowCount = 0
@@ -166,7 +165,7 @@ Partial Public Class ScanDialogue
             ' The match ignores case, so "MGCPlus" here also matches "MGCplus".
             If TInternDevice.Family.ToLower = selectedFamily.ToLower Then
                 If wDebugLevel > 3 Then
-                    OutputDebugString("Client: Lib: Device: " & CStr(iCounter) & " , SerialNumber: " & TInternDevice.SerialNumber)
+                    OutputDebugString("Client: Lib: Device: " & iCounter & " , SerialNumber: " & TInternDevice.SerialNumber)
                 End If
                 xtblFoundDevices.RowCount = xtblFoundDevices.RowCount + 1
                 Dim iRowNr As Integer
@@ -190,7 +189,7 @@ Partial Public Class ScanDialogue
                 ' IP, e.g. 5001 is a base and 5002 at that IP becomes its child node. A module
                 ' whose IP has no base row never gets a node.
                 If xtblFoundDevices.Item(4, row).Value < 5002 Then
-                    rootNode.Nodes.Add(CStr(row), CType(xtblFoundDevices.Item(0, row).Value & " (" & strIP & ", " & xtblFoundDevices.Item(2, row).Value & ")", String))
+                    rootNode.Nodes.Add(CStr(row), xtblFoundDevices.Item(0, row).Value & " (" & strIP & ", " & xtblFoundDevices.Item(2, row).Value & ")")
                     If Not dictIPs.ContainsKey(strIP) Then
                         dictIPs.Add(strIP, row)
                     End If
@@ -202,7 +201,7 @@ Partial Public Class ScanDialogue
                         Dim i As Integer
                         For i = 1 To UBound(dictCX27.Item(strIP))
                             Dim rowToAdd As Integer = dictCX27.Item(strIP)(i)
-                            rootNode.Nodes(CStr(row)).Nodes.Add(CStr(rowToAdd), CType(xtblFoundDevices.Item(0, rowToAdd).Value & " (" & xtblFoundDevices.Item(2, rowToAdd).Value & ")", String))
+                            rootNode.Nodes(CStr(row)).Nodes.Add(CStr(rowToAdd), xtblFoundDevices.Item(0, rowToAdd).Value & " (" & xtblFoundDevices.Item(2, rowToAdd).Value & ")")
                         Next
                     End If
 
@@ -211,11 +210,9 @@ Partial Public Class ScanDialogue
                         ReDim Preserve dictCX27.Item(strIP)(UBound(dictCX27.Item(strIP)) + 1)
                         dictCX27.Item(strIP)(UBound(dictCX27.Item(strIP))) = row
                     Else
-                        dictCX27.Add(strIP, dblTempFindings)
-                        ' Each IP gets its own array. Without this, every IP would write into the
-                        ' shared dblTempFindings. Slot 0 is kept for the base row, and modules
-                        ' start at slot 1.
-                        dictCX27.Item(strIP) = New Integer(1) {}
+                        ' Each IP gets its own array. Slot 0 is kept for the base row, and
+                        ' modules start at slot 1.
+                        dictCX27.Add(strIP, New Integer(1) {})
                         dictCX27.Item(strIP)(1) = row
                     End If
                     ' The base was already seen, so the module is attached directly. The
@@ -224,13 +221,13 @@ Partial Public Class ScanDialogue
                         If xtblFoundDevices.Item(4, dictIPs.Item(strIP)).Value < 5002 Then
                             dictCX27.Item(strIP)(0) = dictIPs.Item(strIP)
                             If Not rootNode.Nodes.Item(CStr(dictCX27.Item(strIP)(0))).Nodes.ContainsKey(CStr(row)) Then
-                                rootNode.Nodes.Item(CStr(dictCX27.Item(strIP)(0))).Nodes.Add(CStr(row), CType(xtblFoundDevices.Item(0, row).Value & " (" & xtblFoundDevices.Item(2, row).Value & ")", String))
+                                rootNode.Nodes.Item(CStr(dictCX27.Item(strIP)(0))).Nodes.Add(CStr(row), xtblFoundDevices.Item(0, row).Value & " (" & xtblFoundDevices.Item(2, row).Value & ")")
                             End If
                         End If
                     End If
                 End If
             Else
-                rootNode.Nodes.Add(CStr(row), CType(xtblFoundDevices.Item(0, row).Value & " (" & xtblFoundDevices.Item(1, row).Value & ", " & xtblFoundDevices.Item(2, row).Value & ")", String))
+                rootNode.Nodes.Add(CStr(row), xtblFoundDevices.Item(0, row).Value & " (" & xtblFoundDevices.Item(1, row).Value & ", " & xtblFoundDevices.Item(2, row).Value & ")")
             End If
         Next row
         rootNode.Expand()
@@ -260,17 +257,17 @@ Partial Public Class ScanDialogue
         End If
         ' The root is no device.
         MultiSelectTreeView1.DeselectNode(MultiSelectTreeView1.Nodes("R"))
-        Dim NumberOfSelectedNodes As Integer = CInt(MultiSelectTreeView1.SelectedNodes.Count)
+        Dim NumberOfSelectedNodes As Integer = MultiSelectTreeView1.SelectedNodes.Count
         ' Kept for a clash, which leaves the scanned devices in the dialog.
         Dim astrScannedDevices(,) As String = astrFoundDevices
         Dim intScannedDevices As Integer = intNumberOfDevices
         intNumberOfDevices = NumberOfSelectedNodes
-        OutputDebugString("intNumberOfDevices: " & CStr(intNumberOfDevices))
+        OutputDebugString("intNumberOfDevices: " & intNumberOfDevices)
         ' One row per selected node, with eight columns. With no selection the array is empty and
         ' the dialog still closes with 0.
         ReDim astrFoundDevices(intNumberOfDevices - 1, 7)
 
-        Me.Cursor = (System.Windows.Forms.Cursors.WaitCursor)
+        Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
 
         For row = 0 To intNumberOfDevices - 1
             Z = CInt(MultiSelectTreeView1.SelectedNodes.Item(row).Name)
@@ -281,7 +278,7 @@ Partial Public Class ScanDialogue
             If dictDeviceNames.ContainsKey(astrFoundDevices(row, 0)) Then
                 astrFoundDevices = astrScannedDevices
                 intNumberOfDevices = intScannedDevices
-                Me.Cursor = (System.Windows.Forms.Cursors.Default)
+                Me.Cursor = System.Windows.Forms.Cursors.Default
                 dictDeviceNames.Clear()
                 MsgBox(MeldungAktual("Msg23"), MsgBoxStyle.Exclamation, "")
 
@@ -289,7 +286,7 @@ Partial Public Class ScanDialogue
             ElseIf dictSDeviceNames.ContainsKey(astrFoundDevices(row, 0)) Then
                 astrFoundDevices = astrScannedDevices
                 intNumberOfDevices = intScannedDevices
-                Me.Cursor = (System.Windows.Forms.Cursors.Default)
+                Me.Cursor = System.Windows.Forms.Cursors.Default
                 dictDeviceNames.Clear()
                 MsgBox(MeldungAktual("Msg23"), MsgBoxStyle.Exclamation, "")
                 Exit Sub
