@@ -39,7 +39,7 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
         Dim TempDevice As Device
         Dim objDeviceConfig As New DeviceConfig
         Dim TempDeviceList As New List(Of Device)
-        Dim blnAnyError As String = ""
+        Dim strAnyError As String = ""
         Cursor = Cursors.WaitCursor
         TempDeviceList.Clear()
         ' Iterates a snapshot because Devices is handed to the calls below. Changing a List while
@@ -54,18 +54,18 @@ Partial Public Class ConfigDialog  'Code management of SignalConfiguration
                 If Not 0 = HandleDevices(TempDevice, Devices, True) Then
                     ' Collects the names of devices whose handling returned non-zero, one per
                     ' line, for a single message at the end.
-                    If blnAnyError = "" Then
-                        blnAnyError = TempDevice.Name
+                    If strAnyError = "" Then
+                        strAnyError = TempDevice.Name
                     Else
-                        blnAnyError = blnAnyError + vbCrLf + TempDevice.Name
+                        strAnyError = strAnyError + vbCrLf + TempDevice.Name
                     End If
                 End If
             Else
             End If
         Next
         Cursor = Cursors.Default
-        If blnAnyError <> "" Then
-            MsgBox(MeldungAktual("Msg10") & vbCrLf & blnAnyError, MsgBoxStyle.Information, "")
+        If strAnyError <> "" Then
+            MsgBox(MeldungAktual("Msg10") & vbCrLf & strAnyError, MsgBoxStyle.Information, "")
         End If
     End Sub
 

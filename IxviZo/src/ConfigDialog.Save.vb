@@ -273,15 +273,15 @@ Partial Public Class ConfigDialog
         Dim _Connector As XmlElement
         Dim _Device As XmlElement
         Dim _Node As XmlNodeList
-        Dim _RateList As Double
+        Dim _Rate As Double
         Dim _content()() As String
         Dim i, j As Integer
         Dim k As Integer
-        Dim y As XmlNode
+        Dim _Measurement As XmlNode
         Dim TDevice As Device
         Dim TConnector As Connector
         Dim strNoConnector As String
-        Dim Objkx, Objkv As Integer
+        Dim intNumberOfElements, Objkv As Integer
 
         ' Resetting the flags lets each device be written exactly once per save.
         strNoConnector = ""
@@ -302,7 +302,7 @@ Partial Public Class ConfigDialog
         For Each _subNode As XmlNode In _Node
             If Not (_subNode Is Nothing) Then _subNode.RemoveAll()
         Next
-        y = xmlDoc.SelectSingleNode("/Measurement")
+        _Measurement = xmlDoc.SelectSingleNode("/Measurement")
 
         ' j numbers AvailableChannel terminals across all devices in one sequence. Devices with 4
         ' and 2 connectors give 0..3 and 4..5.
@@ -311,7 +311,7 @@ Partial Public Class ConfigDialog
             For Each DeleteDevice As String In listDeleteDevices
                 _Connector = xmlDoc.CreateElement("DeleteDevice")
                 _Connector.SetAttribute("Device", DeleteDevice)
-                y.AppendChild(_Connector)
+                _Measurement.AppendChild(_Connector)
             Next
         End If
         ' Loop over all devices
@@ -319,19 +319,19 @@ Partial Public Class ConfigDialog
             If Not TDevice.blnAlreadyInXML Then
                 Objkv = 0
                 _Device = xmlDoc.CreateElement("Device")
-                _content = GetContent(TDevice, Objkx)
-                For i = 0 To Objkx - 1
+                _content = GetContent(TDevice, intNumberOfElements)
+                For i = 0 To intNumberOfElements - 1
                     ' The bookkeeping flag and any value containing "System." are left out of the
                     ' Device attributes.
                     If _content(0)(i) <> "blnAlreadyInXML" And InStr(_content(1)(i), "System.") = 0 Then _Device.SetAttribute(_content(0)(i), _content(1)(i))
                 Next
-                y.AppendChild(_Device)
+                _Measurement.AppendChild(_Device)
                 TDevice.blnAlreadyInXML = True
 
                 ' Supported rates are numbered from 1: SupRate1, SupRate2, ...
                 k = 1
-                For Each _RateList In TDevice.SupportedRates
-                    _Device.SetAttribute("SupRate" & k, _RateList)
+                For Each _Rate In TDevice.SupportedRates
+                    _Device.SetAttribute("SupRate" & k, _Rate)
                     k = k + 1
                 Next
                 ' Loop over all channels of device
@@ -344,18 +344,18 @@ Partial Public Class ConfigDialog
                     TConnector.Terminal = j
                     j += 1
                     Objkv += 1
-                    _content = GetContent(TConnector, Objkx)
-                    For i = 0 To Objkx - 1
+                    _content = GetContent(TConnector, intNumberOfElements)
+                    For i = 0 To intNumberOfElements - 1
                         'jetzt sensor durchlaufen
                         If _content(0)(i) <> "Sensor" Then
                             _Connector.SetAttribute(_content(0)(i), _content(1)(i))
                         End If
                     Next
-                    _content = GetContent(TConnector.Sensor, Objkx)
-                    For i = 0 To Objkx - 1
+                    _content = GetContent(TConnector.Sensor, intNumberOfElements)
+                    For i = 0 To intNumberOfElements - 1
                         _Connector.SetAttribute(_content(0)(i), _content(1)(i))
                     Next
-                    y.AppendChild(_Connector)
+                    _Measurement.AppendChild(_Connector)
                 Next
             End If
         Next
@@ -372,7 +372,7 @@ Partial Public Class ConfigDialog
         Else
             _Device.SetAttribute("SaveFilter", "True")
         End If
-        y.AppendChild(_Device)
+        _Measurement.AppendChild(_Device)
         ' Loop over all connected channels
         For Objkv = 0 To xtbAusgewSig.RowCount - 1
             intAktRow = Objkv
@@ -400,17 +400,17 @@ Partial Public Class ConfigDialog
                 ' Dots in signal names become hyphens, so "Force.X" is saved as "Force-X". The
                 ' connector object keeps the changed name.
                 TConnector.Signalname = Replace(TConnector.Signalname, ".", "-")
-                _content = GetContent(TConnector, Objkx)
+                _content = GetContent(TConnector, intNumberOfElements)
                 ' A later connector or sensor attribute called "Name" would replace this value.
                 _Device.SetAttribute("Name", xtbAusgewSig(1, Objkv).Value)
-                For i = 0 To Objkx - 1
+                For i = 0 To intNumberOfElements - 1
                     If _content(0)(i) <> "Sensor" Then
                         _Device.SetAttribute(_content(0)(i), _content(1)(i))
                         If wDebugLevel > 3 Then OutputDebugString("Lib: " + _content(0)(i) + ": " + _content(1)(i))
                     End If
                 Next
-                _content = GetContent(TConnector.Sensor, Objkx)
-                For i = 0 To Objkx - 1
+                _content = GetContent(TConnector.Sensor, intNumberOfElements)
+                For i = 0 To intNumberOfElements - 1
                     _Device.SetAttribute(_content(0)(i), _content(1)(i))
                     If wDebugLevel > 3 Then OutputDebugString("Lib: " + _content(0)(i) + ": " + _content(1)(i))
                 Next
@@ -420,7 +420,7 @@ Partial Public Class ConfigDialog
                 Else
                     _Device.SetAttribute("Active", "True")
                 End If
-                y.AppendChild(_Device)
+                _Measurement.AppendChild(_Device)
                 j = j + 1
             End If
         Next

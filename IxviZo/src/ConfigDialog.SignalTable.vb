@@ -21,7 +21,7 @@ Partial Public Class ConfigDialog
                                  ByVal e As System.EventArgs) Handles btnInListe.Click
         Dim blnFound As Boolean, blnIsBridge As Boolean, blnIsBattery As Boolean, blnIsCAN As Boolean
         Dim loopX As Object
-        Dim TVariable As Device
+        Dim TDevice As Device
         Dim TConnector As Connector
 
         Dim tbWarning As String = ""     ' channelname of connectors in use list
@@ -54,8 +54,8 @@ Partial Public Class ConfigDialog
                                           Len(tvwNodeCol(keys(loopX)).Parent.Parent.Name) - 1)
                     End If
                     blnFound = False
-                    TVariable = Devices.Find(AddressOf FindDeviceListname)
-                    If Not IsNothing(TVariable) Then
+                    TDevice = Devices.Find(AddressOf FindDeviceListname)
+                    If Not IsNothing(TDevice) Then
                         blnFound = True
                     End If
                     If blnFound Then
@@ -65,7 +65,7 @@ Partial Public Class ConfigDialog
                         strAktKonnector = Strings.Right(tvwNodeCol(keys(loopX)).Name, _
                                                 Len(tvwNodeCol(keys(loopX)).Name) - 1)
                         blnFound = False
-                        TConnector = TVariable.Connectors.Find(AddressOf FindConnectorListname)
+                        TConnector = TDevice.Connectors.Find(AddressOf FindConnectorListname)
                         If Not IsNothing(TConnector) Then
                             blnFound = True
                         End If
@@ -99,8 +99,8 @@ Partial Public Class ConfigDialog
                                 xtbAusgewSig.RowCount = xtbAusgewSig.RowCount - 1
                             Else
                                 ' Daten des Kanals selktierten Zeile einfügen
-                                TConnector.Devicename = TVariable.SerialNumber
-                                TConnector.Deviceindex = TVariable.DeviceIndex
+                                TConnector.Devicename = TDevice.SerialNumber
+                                TConnector.Deviceindex = TDevice.DeviceIndex
                                 TConnector.blnUsed = True
                                 TConnector.Signalname = TConnector.Channelname
                                 ' in Excel Datentabelle sind keine Punkte als Zeichen in Spaltenname zulässig!
@@ -154,11 +154,11 @@ Partial Public Class ConfigDialog
                                     End If
                                 End If
                                 xtbAusgewSig.Item(4, xtbAusgewSig.RowCount - 1).Value = 1
-                                If Not IsNothing(TVariable) Then
-                                    xtbAusgewSig.Item(5, xtbAusgewSig.RowCount - 1).Value = TVariable.SerialNumber
-                                    xtbAusgewSig.Item(7, xtbAusgewSig.RowCount - 1).Value = TVariable.IPAddress
-                                    xtbAusgewSig.Item(11, xtbAusgewSig.RowCount - 1).Value = TVariable.Port
-                                    xtbAusgewSig.Item(12, xtbAusgewSig.RowCount - 1).Value = TVariable.Family
+                                If Not IsNothing(TDevice) Then
+                                    xtbAusgewSig.Item(5, xtbAusgewSig.RowCount - 1).Value = TDevice.SerialNumber
+                                    xtbAusgewSig.Item(7, xtbAusgewSig.RowCount - 1).Value = TDevice.IPAddress
+                                    xtbAusgewSig.Item(11, xtbAusgewSig.RowCount - 1).Value = TDevice.Port
+                                    xtbAusgewSig.Item(12, xtbAusgewSig.RowCount - 1).Value = TDevice.Family
                                 End If
                                 xtbAusgewSig.Item(6, xtbAusgewSig.RowCount - 1).Value = TConnector.Connectorindex
                                 xtbAusgewSig.Item(8, xtbAusgewSig.RowCount - 1).Value = TConnector.Sensor.EngineeringUnit
@@ -249,7 +249,7 @@ Partial Public Class ConfigDialog
         Dim intZ As Integer()
         Dim intA As Integer()
         Dim intStore As Integer
-        Dim TVariable As Device
+        Dim TDevice As Device
         Dim TConnector As Connector
 
         ' One slot more than the selected cell count. The array is trimmed once the number of
@@ -291,9 +291,9 @@ Partial Public Class ConfigDialog
         For intI = 0 To UBound(intZ)
             strAktDev = xtbAusgewSig(5, intZ(intI)).Value
             strAktKonnector = xtbAusgewSig(1, intZ(intI)).Value
-            TVariable = Devices.Find(AddressOf FindDeviceListname)
-            If Not IsNothing(TVariable) Then
-                TConnector = TVariable.Connectors.Find(AddressOf FindConnectorListname)
+            TDevice = Devices.Find(AddressOf FindDeviceListname)
+            If Not IsNothing(TDevice) Then
+                TConnector = TDevice.Connectors.Find(AddressOf FindConnectorListname)
                 If Not IsNothing(TConnector) Then
                     TConnector.blnUsed = False
                 End If

@@ -48,12 +48,12 @@ Partial Public Class ConfigWarning
     End Sub
     '--------------------------------------------------------------------------------
     Private Function MeldungAktual(ByVal txtMeldung As Object) As Object
-        Dim CultereInfo As System.Globalization.CultureInfo = System.Windows.Forms.Application.CurrentCulture
+        Dim CultureInfo As System.Globalization.CultureInfo = System.Windows.Forms.Application.CurrentCulture
         ' Returns "" when no resource exists for the key in Application.CurrentCulture or its
         ' fallbacks.
         MeldungAktual = ""
         Dim strInfo As String
-        strInfo = My.Resources.ResourceManager.GetString(CStr(txtMeldung), CultereInfo)
+        strInfo = My.Resources.ResourceManager.GetString(CStr(txtMeldung), CultureInfo)
         If Not IsNothing(strInfo) Then MeldungAktual = strInfo
     End Function
     '---------------------------------------------------------------------------------
@@ -95,8 +95,8 @@ Partial Public Class ConfigWarning
     End Sub
     '-------------------------------------------------------------------------------
     Private Sub btnInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInfo.Click
-        Dim CultereInfo As System.Globalization.CultureInfo = System.Windows.Forms.Application.CurrentCulture
+        Dim CultureInfo As System.Globalization.CultureInfo = System.Windows.Forms.Application.CurrentCulture
         ' Shows resource txtInfo01 for the current culture, and the dialog stays open afterwards.
-        MsgBox(My.Resources.ResourceManager.GetString("txtInfo01", CultereInfo), MsgBoxStyle.OkOnly, "SELDAVIK")
+        MsgBox(My.Resources.ResourceManager.GetString("txtInfo01", CultureInfo), MsgBoxStyle.OkOnly, "SELDAVIK")
     End Sub
 End Class

@@ -47,7 +47,7 @@ Public Class Device
         Dim Connector As Connector
         Dim astrLconnectors As String(,)
         Dim i As Integer
-        Dim Ergebnis As Integer, GefiltertesErgebnis As Integer
+        Dim NrOfConnectors As Integer, NrOfRates As Integer
         Dim AbtastrateArray As Double()
 
         Dim strToDebug As String
@@ -61,11 +61,11 @@ Public Class Device
         'get the connectors of the device
         '------------------------------
 
-        API.GetConnectors(DeviceNo, astrLconnectors, Ergebnis, AbtastrateArray, GefiltertesErgebnis)
-        SupportedRates = AbtastrateArray.Take(GefiltertesErgebnis).ToList()
+        API.GetConnectors(DeviceNo, astrLconnectors, NrOfConnectors, AbtastrateArray, NrOfRates)
+        SupportedRates = AbtastrateArray.Take(NrOfRates).ToList()
         ' A result count of zero or less leaves Connectors empty.
-        If (Ergebnis > 0) Then
-            For i = 0 To Ergebnis
+        If (NrOfConnectors > 0) Then
+            For i = 0 To NrOfConnectors
                 Connector = New Connector()
 
                 ' A blank name is replaced in the array itself, using the unit in column 7
