@@ -17,8 +17,7 @@ Imports Seldavik.Api.Pmx       ' Pmx restricted data
 
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated(), _
-Global.Microsoft.VisualBasic.ComClass("4B995B9E-4E76-471C-AD8D-2D55106B36C1", _
-"F54D6251-FCFD-45B0-A931-1DB6AB89A10D", "54237DDC-3DEA-4BC4-97C6-CE5F9EBF7329")> _
+Global.Microsoft.VisualBasic.ComClass(ConfigDialog.ClassId, ConfigDialog.InterfaceId, ConfigDialog.EventsId)> _
 Partial Public Class ConfigDialog
     Inherits System.Windows.Forms.Form
 

@@ -1,4 +1,4 @@
-<Global.Microsoft.VisualBasic.ComClass("48263322-9A89-4F04-BE44-4903A7C3B17A", "03445A0F-07EF-4926-8FDD-6D7DEBC83AB8", "E03572B8-A03A-41AA-AD8A-1AABE9DFD2E9")> _
+<Global.Microsoft.VisualBasic.ComClass(ConfigWarning.ClassId, ConfigWarning.InterfaceId, ConfigWarning.EventsId)> _
 Partial Public Class ConfigWarning
     Inherits System.Windows.Forms.Form
 
@@ -6,8 +6,8 @@ Partial Public Class ConfigWarning
 #Region "Automatisch generierter GUID-Code "
 
     ''' <summary>
-    ''' These must equal the ComClass attribute arguments. Changing either one alters the COM
-    ''' identity that registered clients look up.
+    ''' The ComClass attribute takes these. Changing either one alters the COM identity that
+    ''' registered clients look up.
     ''' </summary>
     Public Const ClassId As String = "48263322-9A89-4F04-BE44-4903A7C3B17A"
     Public Const InterfaceId As String = "03445A0F-07EF-4926-8FDD-6D7DEBC83AB8"
